@@ -6,6 +6,10 @@
 Public Class clsConstDra
    Inherits clsConst
 
+   ' 表示文字列用リソース（resError）
+   Private m_cLocRM As New System.Resources.ResourceManager(GetType(clsConstDra).Assembly.GetName().Name + ".resError", GetType(clsConstDra).Assembly)
+   Private m_CI As New System.Globalization.CultureInfo("ja-JP")
+
 #Region " 定数 "
 
    Public Enum eAve
