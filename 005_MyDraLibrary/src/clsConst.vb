@@ -40,11 +40,12 @@ Public Class clsConst
     ' *** 小数点位置（0～5）
     ' ****************************************************************************************
     ''' <summary>
-    ''' Seven # marks with n of them after the point, for example 2 gives "####.##".
+    ''' Seven characters with n # marks after the point: 0 gives "#######", 2 gives "####.##".
     ''' </summary>
     Public Function GetDPointString(ByVal n As Integer) As String
         Select Case n
-            Case 0 To 5 : GetDPointString = New String("#"c, 7 - n) & If(n = 0, String.Empty, "." & New String("#"c, n))
+            Case 0 : GetDPointString = "#######"
+            Case 1 To 5 : GetDPointString = New String("#"c, 6 - n) & "." & New String("#"c, n)
             Case Else : GetDPointString = String.Empty
         End Select
     End Function

@@ -567,19 +567,19 @@ Public Class clsDraCtrl
                         If nERR11(ii - 1) = 1 Then                      'ERR11
                             ' B = -MDT*A cancels the remaining offset. Example: MDT 120 and A 0.5
                             ' give B = -60.
-                            cChConds.Item(ii).sngCoeffB = nMDT(ii - 1) * cChConds.Item(ii).sngCoeffA * -1
+                            cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
                         ElseIf nERR12(ii - 1) = 1 Then                  'ERR12(BAL1の場合以外有り得ない)
                             ' 32767 is the reply taken as a forced judgement, and it leaves B at
                             ' 0.
                             If nMDT(ii - 1) = 32767 Then               'バランスできない場合→1698側の強制判定
-                                cChConds.Item(ii).sngCoeffB = 0
+                                cChConds(ii).sngCoeffB = 0
                             ElseIf blnStarinOption = True Then          'バランス2ボタンでスタ（検定用）の場合
-                                cChConds.Item(ii).sngCoeffB = nMDT(ii - 1) * cChConds.Item(ii).sngCoeffA * -1
+                                cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
                             Else                                       'バランス2ボタンでスタ以外の場合
-                                cChConds.Item(ii).sngCoeffB = 0
+                                cChConds(ii).sngCoeffB = 0
                             End If
                         Else
-                            cChConds.Item(ii).sngCoeffB = 0
+                            cChConds(ii).sngCoeffB = 0
                         End If
                     End If
                 Next
@@ -726,7 +726,7 @@ Public Class clsDraCtrl
                 If m_cIF.sResponseArray(0).IndexOf("ERR") = -1 Then
                     '生きているアンプを見つけた 
                     For kk As Integer = 1 To ii
-                        cDraCond.cDraChConds.Item(kk).nHardOnOff = 1
+                        cDraCond.cDraChConds(kk).nHardOnOff = 1
                     Next
                     Exit For
                 Else
