@@ -40,6 +40,10 @@ Partial Class uctlMyGrid
         Me.pnlSplit.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.pnlSplit.Name = "pnlSplit"
         '
+        'pictDataFixed
+        '
+        Me.pictDataFixed.BackColor = System.Drawing.SystemColors.Control
+        '
         'pictHeader1, pictData1, scrlV1
         '
         Me.pictHeader1.Visible = False

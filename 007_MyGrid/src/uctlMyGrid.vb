@@ -82,6 +82,12 @@ Public Class uctlMyGrid
     Private m_nSplitHeight As Integer = 0
     Private m_nActivePane As Integer = 0
 
+    ''' <summary>
+    ''' 列幅変更中の列（-1 = なし）と、データ部に引く位置線の下の絵の退避先
+    ''' </summary>
+    Private m_nResizeCol As Integer = -1
+    Private m_cCutBuf As New clsImageCutBuf
+
     Protected m_tHeaderFixedBackColor As Color = SystemColors.Control
     Protected m_tHeaderFixedForeColor As Color = SystemColors.WindowText
     Protected m_tDataFixedBackColor As Color = SystemColors.Control
@@ -895,6 +901,64 @@ Public Class uctlMyGrid
     ''' <summary>
     ''' フォーカスはキー入力を受けるデータ部へ渡す
     ''' </summary>
+    ''' <summary>
+    ''' 列見出しの右端（前後1ピクセル）をドラッグして列幅を変える。ドラッグ中は上のペインに位置線を引く
+    ''' </summary>
+    Private Sub pictDataFixed_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseDown
+        If e.Button = MouseButtons.Left Then
+            m_nResizeCol = m_cDataColumnConds.SearchColumnRight(e.X)
+            If m_nResizeCol >= 0 Then
+                m_cCutBuf.cSourceImage = m_imgData(0)
+                SetResizeLine(e.X)
+            End If
+        End If
+    End Sub
+
+    Private Sub pictDataFixed_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseMove
+        If m_nResizeCol >= 0 Then
+            SetResizeLine(e.X)
+        ElseIf m_cDataColumnConds.SearchColumnRight(e.X) >= 0 Then
+            pictDataFixed.Cursor = Cursors.VSplit
+        Else
+            pictDataFixed.Cursor = Cursors.Default
+        End If
+        RaiseEvent evtMouseMove(Me, -1, -1, e)
+    End Sub
+
+    Private Sub pictHeader_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictHeaderFixed.MouseMove, pictHeader0.MouseMove, pictHeader1.MouseMove
+        RaiseEvent evtMouseMove(Me, -1, -1, e)
+    End Sub
+
+    Private Sub pictDataFixed_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseUp
+        If m_nResizeCol >= 0 Then
+            m_cCutBuf.Paste()
+            With m_cDataColumnConds.Item(m_nResizeCol)
+                ' nRight - nWidth は列の左隣の位置
+                .nWidth = Math.Max(4, e.X - (.nRight - .nWidth))
+            End With
+            m_nResizeCol = -1
+            SetLayout()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Puts back the picture under the previous line, keeps the strip under the new one and draws
+    ''' the line there.
+    ''' </summary>
+    Private Sub SetResizeLine(ByVal nX As Integer)
+        Dim img As Bitmap = m_cCutBuf.cSourceImage
+        m_cCutBuf.Paste()
+        m_cCutBuf.tRect = New Rectangle(Math.Max(0, Math.Min(nX, img.Width - 1)), 0, 1, img.Height)
+        m_cCutBuf.Cut()
+
+        Dim gr As Graphics = Graphics.FromImage(img)
+        gr.DrawLine(Pens.Black, m_cCutBuf.tRect.X, 0, m_cCutBuf.tRect.X, img.Height)
+        gr.Dispose()
+        gr = pictData0.CreateGraphics()
+        gr.DrawImage(img, 0, 0)
+        gr.Dispose()
+    End Sub
+
     Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
         MyBase.OnGotFocus(e)
         m_pictData(m_nActivePane).Focus()
