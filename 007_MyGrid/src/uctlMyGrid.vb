@@ -33,36 +33,36 @@ Public Class uctlMyGrid
     ''' <summary>
     ''' 表示データ（1列 = 1項目）
     ''' </summary>
-    Protected m_cHeaderItems As MyData.clsItemCollection
-    Protected m_cDataItems As MyData.clsItemCollection
+    Private m_cHeaderItems As MyData.clsItemCollection
+    Private m_cDataItems As MyData.clsItemCollection
 
     ''' <summary>
     ''' データセルの色
     ''' </summary>
-    Protected m_cDataCellStatus As New clsCellStatusCollection
+    Private m_cDataCellStatus As New clsCellStatusCollection
 
     ''' <summary>
     ''' 選択範囲と、その起点（マウスダウンしたセル）
     ''' </summary>
-    Protected m_cSelectedCell As New clsSelectedCell
+    Private m_cSelectedCell As New clsSelectedCell
     Private m_nDownRow As Integer = -1
     Private m_nDownCol As Integer = -1
     Private m_blnDrag As Boolean = False
 
-    Protected m_nNumOfRow As Integer = 2
-    Protected m_nFixedNumOfRow As Integer = 2
+    Private m_nNumOfRow As Integer = 2
+    Private m_nFixedNumOfRow As Integer = 2
     Protected m_nRowHeight As Integer = 20
-    Protected m_blnVScrollBar As Boolean = True
-    Protected m_blnHScrollBar As Boolean = True
-    Protected m_blnEnabled As Boolean = True
+    Private m_blnVScrollBar As Boolean = True
+    Private m_blnHScrollBar As Boolean = True
+    Private m_blnEnabled As Boolean = True
 
     ''' <summary>
     ''' 描画用イメージ。ヘッダーとデータは分割ペインごと（0:上, 1:下）
     ''' </summary>
-    Protected m_imgHeaderFixed As Bitmap = New Bitmap(1, 1)
+    Private m_imgHeaderFixed As Bitmap = New Bitmap(1, 1)
     Protected m_imgDataFixed As Bitmap = New Bitmap(1, 1)
     Protected m_imgHeader() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
-    Protected m_imgData() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
+    Private m_imgData() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
 
     Private m_pictHeader() As PictureBox
     Private m_pictData() As MyPictureBox
@@ -88,14 +88,14 @@ Public Class uctlMyGrid
     Private m_nResizeCol As Integer = -1
     Private m_cCutBuf As New clsImageCutBuf
 
-    Protected m_tHeaderFixedBackColor As Color = SystemColors.Control
-    Protected m_tHeaderFixedForeColor As Color = SystemColors.WindowText
+    Private m_tHeaderFixedBackColor As Color = SystemColors.Control
+    Private m_tHeaderFixedForeColor As Color = SystemColors.WindowText
     Protected m_tDataFixedBackColor As Color = SystemColors.Control
     Protected m_tDataFixedForeColor As Color = SystemColors.WindowText
-    Protected m_tHeaderBackColor As Color = SystemColors.Control
-    Protected m_tHeaderForeColor As Color = SystemColors.WindowText
-    Protected m_tDataGridColor As Color = SystemColors.ControlLight
-    Protected m_tDataSelectedColor As Color = Color.FromArgb(128, 49, 106, 197)
+    Private m_tHeaderBackColor As Color = SystemColors.Control
+    Private m_tHeaderForeColor As Color = SystemColors.WindowText
+    Private m_tDataGridColor As Color = SystemColors.ControlLight
+    Private m_tDataSelectedColor As Color = Color.FromArgb(128, 49, 106, 197)
 #End Region
 
     Public Sub New()

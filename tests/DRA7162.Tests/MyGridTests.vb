@@ -53,35 +53,31 @@ Public Class MyGridTests
         c.GetType().GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, New Type() {e.GetType()}, Nothing).Invoke(c, New Object() {e})
     End Sub
 
-    ''' <summary>
-    ''' Gives the tests the picture the upper data pane was drawn from.
-    ''' </summary>
-    Private Class ShownGrid
-        Inherits MyGrid.uctlMyGrid
-        Public Function CellPixels(ByVal r As Rectangle) As String
-            Dim s As New Text.StringBuilder
-            For x As Integer = r.Left To r.Right - 1
-                For y As Integer = r.Top To r.Bottom - 1
-                    s.Append(m_imgData(0).GetPixel(x, y).ToArgb())
-                Next
+    Private Shared Function CellPixels(ByVal p As Control, ByVal r As Rectangle) As String
+        Dim bmp As New Bitmap(p.Width, p.Height)
+        Dim s As New Text.StringBuilder
+        p.DrawToBitmap(bmp, New Rectangle(0, 0, p.Width, p.Height))
+        For x As Integer = r.Left To r.Right - 1
+            For y As Integer = r.Top To r.Bottom - 1
+                s.Append(bmp.GetPixel(x, y).ToArgb())
             Next
-            Return s.ToString()
-        End Function
-    End Class
+        Next
+        Return s.ToString()
+    End Function
 
     <Fact>
     Public Sub BalanceLayoutShowsTextsSetIntoIt()
-        Dim g As New ShownGrid
+        Dim g As New MyGrid.uctlMyGrid
         Using f As Form = SetUp(g)
             Dim rectCell As New Rectangle(60, 60, 59, 19)
-            Dim sBefore As String = g.CellPixels(rectCell)
+            Dim sBefore As String = CellPixels(DataPicture(g), rectCell)
             ' Row 3 lies past the items' first size: CreateItems grew them to nNumOfRow.
             g.SetText(3, 1, "12.5")
             g.SetTextHeader(3, 0, "DRA 4")
             Redraw(g)
             Assert.Equal("12.5", g.GetText(3, 1))
             Assert.Equal("DRA 4", g.cHeaderItems.GetValueStringByIndex(0, 3))
-            Assert.NotEqual(sBefore, g.CellPixels(rectCell))
+            Assert.NotEqual(sBefore, CellPixels(DataPicture(g), rectCell))
         End Using
     End Sub
 
