@@ -585,7 +585,7 @@ Public Class clsPrintTestDataSub
 
             ' One line is drawn, for the single channel pair added below.
             .nNumOfLine = 1
-            .cLines.SetLine(0, Color.Black, eLineStyles.Solid, GetPixelWidth(1), Color.Black, eMarkStyles.NoMark, 0, 0, Color.Black, eMarkStyles.NoMark, 9, 0, Color.Black, eMarkStyles.WhiteBox, 0, 0)
+            .cLines.SetLine(0, Color.Black, eLineStyles.nSolid, GetPixelWidth(1), Color.Black, eMarkStyles.nNone, 0, 0, Color.Black, eMarkStyles.nNone, 9, 0, Color.Black, eMarkStyles.nRectangle, 0, 0)
             With .cChs
                 .Clear()
                 Dim cCh As New clsCh

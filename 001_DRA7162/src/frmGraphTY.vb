@@ -425,7 +425,7 @@ Public Class frmGraphTY
 
             '1チャート1Point
             .nNumOfLine = 1 '本数
-            .cLines.SetLine(0, Color.Red, MyGraph.eLineStyles.Solid, 1, Color.Red, MyGraph.eMarkStyles.Solid, 0, 1, Color.Red, MyGraph.eMarkStyles.None, 0, 1, Color.Red, MyGraph.eMarkStyles.None, 0, 1)
+            .cLines.SetLine(0, Color.Red, MyGraph.eLineStyles.nSolid, 1, Color.Red, MyGraph.eMarkStyles.nRectangleFill, 0, 1, Color.Red, MyGraph.eMarkStyles.nNone, 0, 1, Color.Red, MyGraph.eMarkStyles.nNone, 0, 1)
 
             '配置チャンネルNo.、チャンネル名、モニタデータ、表示
             .cChs.SetCh(0, 0, cYAxisValidCondTemp.nCh) '1Lineに冗長項目も含めて1つのラインを作成

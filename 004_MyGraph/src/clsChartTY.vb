@@ -574,7 +574,7 @@ Public Class clsChartTY
         SetLineDataMaxMin(sngX, sngY)
         If CheckScale(m_cXAxis, sngXmax, sngXmin) OrElse _
            CheckScale(m_cYAxis, sngYmax, sngYmin) Then
-            nDrawType = clsConst.eDrawType.nMoniPlot
+            nDrawType = clsConst.eDrawType.nAllAndMoniPoint
         End If
         nDrawType = CInt(DrawMoniSet(sngX, sngY))
 
@@ -825,7 +825,7 @@ Public Class clsChartTY
     End Sub
 
     Friend Sub SetExplanatory()
-        Draw(clsConst.eDrawType.nExplanatory)
+        Draw(clsConst.eDrawType.nSetExplanatory)
     End Sub
 
     ''' <summary>
@@ -855,16 +855,16 @@ Public Class clsChartTY
             End If
             If cAxisScale.blnMaxAuto Or cAxisScale.blnMinAuto Then
                 Select Case m_nGraphType 'IN
-                    Case clsConst.eGraphType.nMonit
+                    Case clsConst.eGraphType.nGraph
                         ' The division count is passed on: a scale of 0 to 100 with step 20 gives
-                        ' 5. Monitor mode always rebuilds the scale, copies it into cScaleFixed
+                        ' 5. Graph mode always rebuilds the scale, copies it into cScaleFixed
                         ' and returns True, even when the data fits.
                         cScaleAuto = m_cAutoScale.XY_GetScale(0, cAxisScale.blnMaxAuto, cAxisScale.blnMinAuto, (cScale.sngMax - cScale.sngMin) / cScale.sngStep, sngMax, sngMin)
                         cScale.CopyProperties(cScaleAuto) 'COPY
                         cScaleFixed.CopyProperties(cScale)
                         nflgChanged = True
-                    Case clsConst.eGraphType.nTrend
-                        ' Trend mode only grows. The scale is rebuilt only when data goes beyond
+                    Case clsConst.eGraphType.nMoni
+                        ' Trend (monitor) mode only grows. The scale is rebuilt only when data goes beyond
                         ' its max or min, and it never shrinks when data moves back inside.
                         If cScale.sngMax < sngMax OrElse _
                            cScale.sngMin > sngMin Then
@@ -986,10 +986,10 @@ Public Class clsChartTY
                     DrawAlarm(Gr)
                     Gr.SetClip(m_tRect)
                     DrawLineMass(Gr)
-                Case clsConst.eDrawType.nAll, clsConst.eDrawType.nMoniPlot, clsConst.eDrawType.nAllSetting
+                Case clsConst.eDrawType.nAll, clsConst.eDrawType.nAllAndMoniPoint, clsConst.eDrawType.nSetting
                     ' The extremes are recomputed from all data before this full redraw only when
                     ' either axis auto-scales its maximum.
-                    If nDrawType = clsConst.eDrawType.nAllSetting AndAlso (cXAxis.blnMaxAuto Or cYAxis.blnMaxAuto) Then
+                    If nDrawType = clsConst.eDrawType.nSetting AndAlso (cXAxis.blnMaxAuto Or cYAxis.blnMaxAuto) Then
                         SetScale_ForSetting()
                     End If
                     ' Axes and labels are drawn inside m_tRectClip. The clip is narrowed to
@@ -1009,12 +1009,12 @@ Public Class clsChartTY
                     DrawAlarm(Gr)
                     Gr.SetClip(m_tRect)
                     DrawLineAll(Gr)
-                    If nDrawType = clsConst.eDrawType.nMoniPlot Then
+                    If nDrawType = clsConst.eDrawType.nAllAndMoniPoint Then
                         DrawMoniMark(Gr)
                     End If
                 Case clsConst.eDrawType.nMoniPoint
                     DrawMoniMark(Gr)
-                Case clsConst.eDrawType.nAll_ScrollMoni
+                Case clsConst.eDrawType.nMoniScrollRepeat
                     Gr.SetClip(m_tRectClip)
                     PreDrawGraphBase(Gr)
                     ' The clip is one pixel larger than tRect because DrawRectangle on tRect also
@@ -1056,7 +1056,7 @@ Public Class clsChartTY
                     ' pixels.
                     PostDrawGraphBase(Gr)
                     DrawAlarm(Gr)
-                Case clsConst.eDrawType.nAll_ScrollMoni_Revers
+                Case clsConst.eDrawType.nMoniScrollToRepeat
                     Gr.SetClip(m_tRectClip)
                     PreDrawGraphBase(Gr)
                     Gr.SetClip(New Rectangle(m_tRect.X, m_tRect.Y, m_tRect.Width + 1, m_tRect.Height + 1))
@@ -1088,7 +1088,7 @@ Public Class clsChartTY
                     DrawYAxisMemoriLabel(Gr)
                     PostDrawGraphBase(Gr)
                     DrawAlarm(Gr)
-                Case clsConst.eDrawType.nAll_ScrollTrend
+                Case clsConst.eDrawType.nMoniScrollTop
                     Gr.SetClip(m_tRectClip)
                     PreDrawGraphBase(Gr)
                     Gr.SetClip(New Rectangle(m_tRect.X, m_tRect.Y, m_tRect.Width + 1, m_tRect.Height + 1))
@@ -1448,7 +1448,7 @@ Public Class clsChartTY
 
         ' Trend mode needs imagelistAram with at least four images and shortExplanatoryFlag with
         ' element 0. An exception here is caught by the Try around this call in Draw.
-        If m_nGraphType = clsConst.eGraphType.nTrend Then
+        If m_nGraphType = clsConst.eGraphType.nMoni Then
             'Y説明部のアラームマークを描く
             DrawExplanatoryAlarm(Gr, _
                                  rctDraw.Left + rctDraw.Width - m_imagelistAram.Images(0).Width - 2, _
