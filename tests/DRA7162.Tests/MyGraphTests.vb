@@ -191,4 +191,43 @@ Public Class MyGraphTests
         Assert.False(IsAt(bmp, u, 4, 6, Color.Red))
     End Sub
 
+    <Fact>
+    Public Sub PrintGraphDrawsTheLineOnThePage()
+        ' As clsPrintTestDataSub prints a test data graph.
+        NewGraph(New Single() {0, 10}, New Single() {5, 5})
+        Dim g As New uctlMyGraph()
+        With g
+            .cGrids.Clear()
+            For Each sKey As String In New String() {"BOX", "TICK_X", "GRID_X", "TICK_Y", "GRID_Y"}
+                .cGrids.Add(sKey, New clsGrid(sKey, Color.Black, 1, Drawing2D.DashStyle.Solid))
+            Next
+            .cLabels.Clear()
+            .cDatas = m_cDatas
+            SetAxis(.cXAxis, 0, 10, False)
+            SetAxis(.cYAxis, 0, 10, False)
+            .nNumOfLine = 1
+            .cLines.SetLine(0, Color.Red, eLineStyles.nSolid, 1, Color.Red, eMarkStyles.nNone, 0, 0,
+                            Color.Red, eMarkStyles.nNone, 9, 0, Color.Red, eMarkStyles.nRectangle, 0, 0)
+            .cChs.Clear()
+            Dim cCh As New clsCh
+            cCh.nXCh = 0
+            cCh.nYCh = 1
+            .cChs.Add(0, cCh)
+            .nStartPoint = 0
+            .nEndPoint = 1
+            .SetGraphType_Graph()
+            .SetScale_ForSetting()
+        End With
+        Dim bmp As New Bitmap(400, 300)
+        Dim gr As Graphics = Graphics.FromImage(bmp)
+        gr.Clear(Color.White)
+        g.PrSetRect(gr, New Rectangle(0, 0, 400, 300), 40, 20, 20, 40)
+        g.PrDraw(gr)
+        g.PrResetRect()
+        gr.Dispose()
+        ' Plot area 340 x 240 from (40, 20), so Y = 5 is row 140.
+        Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(210, 140).ToArgb())
+        Assert.Equal(Color.White.ToArgb(), bmp.GetPixel(210, 100).ToArgb())
+    End Sub
+
 End Class
