@@ -864,8 +864,8 @@ Public Class clsChartTY
                         cScaleFixed.CopyProperties(cScale)
                         nflgChanged = True
                     Case clsConst.eGraphType.nMoni
-                        ' Trend (monitor) mode only grows. The scale is rebuilt only when data goes beyond
-                        ' its max or min, and it never shrinks when data moves back inside.
+                        ' Trend (monitor) mode only grows. The scale is rebuilt only when data goes
+                        ' beyond its max or min, and it never shrinks when data moves back inside.
                         If cScale.sngMax < sngMax OrElse _
                            cScale.sngMin > sngMin Then
                             cScaleAuto = m_cAutoScale.XY_GetScale(0, cAxisScale.blnMaxAuto, cAxisScale.blnMinAuto, (cScale.sngMax - cScale.sngMin) / cScale.sngStep, sngMax, sngMin)
