@@ -106,7 +106,7 @@ Public Class clsDra101Ctrl
             For nMem As Integer = bytBuf.Length - 1 To 0 Step -1
                 'retに対応する場所に-1をセット
                 For n As Integer = 0 To nRet_ERRCH.Length - 1
-                    nRet_ERRCH(nMem) = -1
+                    nRet_ERRCH(n) = -1
                 Next
                 AnyCommand("MRY " & bytBuf(nMem).ToString, cDraCond.cDraChConds.nOnOffArray)
 
