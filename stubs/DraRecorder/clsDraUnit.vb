@@ -386,6 +386,8 @@ Public Class clsDraUnit
         Dim sCmd As String = sLine, sArg As String = String.Empty
         If sLine.StartsWith("DIV") Then
             sCmd = "DIV" : sArg = sLine.Substring(3)
+        ElseIf sLine.StartsWith("SEN1;") OrElse sLine.StartsWith("SEN2;") Then   'DRA-101形式
+            sCmd = "SEN" : sArg = sLine.Substring(5)
         ElseIf sLine.IndexOf(" "c) > 0 Then
             sCmd = sLine.Substring(0, sLine.IndexOf(" "c)) : sArg = sLine.Substring(sLine.IndexOf(" "c) + 1).Trim()
         End If

@@ -2,6 +2,8 @@
 ' over LAN (clsSocketCtrl) or, through the NI-488.2 stand-in, over GPIB. One unit per port:
 '   mono DraRecorder.exe [-v] PORT [PORT...]     (port 0 picks a free port; -v logs commands)
 ' Commands end with CR LF or CR; answers end with the delimiter the command came with.
+' Inputs are simulated (clsDraUnit.GetCount); the external trigger input (ETG) sees the trigger of
+' any other unit of this process, else a pulse every 5 s.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
