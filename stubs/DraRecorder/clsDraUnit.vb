@@ -27,7 +27,7 @@ End Class
 ''' One recorded file: the points a trigger captured, with the channel settings of that moment.
 ''' </summary>
 Public Class clsRecFile
-    Public dblTrg, dblStart, dblClk As Double   '秒 (スタンドインの時計)
+    Public dblStart, dblClk As Double           '秒 (スタンドインの時計)
     Public nPoints As Integer
     Public dateTrg As Date
     Public cCh() As clsRecCh
@@ -84,12 +84,6 @@ Public Class clsDraUnit
         Return s_cWatch.Elapsed.TotalSeconds
     End Function
 
-    Public ReadOnly Property dblClk() As Double
-        Get
-            Return m_dblClk
-        End Get
-    End Property
-
     Public Function GetSel() As List(Of Integer)
         Dim lst As New List(Of Integer)
         For ch As Integer = 1 To NUM_CH
@@ -124,7 +118,7 @@ Public Class clsDraUnit
     ''' Reading of channel nCh at time t in counts: unbalance + a slow sine + 50 Hz ripple (με),
     ''' less the balance, scaled by range, bridge voltage and sensitivity. CAL gives its own count.
     ''' </summary>
-    Public Function GetCount(ByVal c As clsRecCh, ByVal nCh As Integer, ByVal t As Double, ByVal blnBal As Boolean, ByVal dblClk As Double) As Integer
+    Private Function GetCount(ByVal c As clsRecCh, ByVal nCh As Integer, ByVal t As Double, ByVal blnBal As Boolean, ByVal dblClk As Double) As Integer
         If c.blnCal Then Return Clip(c.nCal)
         If c.nRng = 0 Then Return 0
         Dim f As Double = 0.1 * nCh
@@ -225,7 +219,7 @@ Public Class clsDraUnit
             If m_sMode = String.Empty Then Exit Do
             Dim tTrg As Double = FindTrg(tNow)
             If tTrg < 0 Then Exit Do
-            m_cOpen = New clsRecFile With {.dblTrg = tTrg, .dblClk = m_dblClk, .nPoints = m_nMemory,
+            m_cOpen = New clsRecFile With {.dblClk = m_dblClk, .nPoints = m_nMemory,
                 .dblStart = tTrg - m_nPreMemory * m_dblClk, .dateTrg = GetRecNow(tTrg), .cCh = New clsRecCh(NUM_CH) {}}
             For ch As Integer = 1 To NUM_CH
                 m_cOpen.cCh(ch) = m_cCh(ch).Clone()
