@@ -1067,7 +1067,7 @@ Public Class frmBalance
         ' is reset for the next round. When the main dialog is monitoring, each unit's arrays are
         ' handed to the owner, and the owner's scroll monitor is started once per round. Otherwise
         ' every process's nFlagMoni is cleared at the end of the round.
-        If m_blnMoni_MainDlg AndAlso m_nMoniOrGraph_ForGrapthTY = modMain.eMoniOrGraph_ForGrapthTY.Moni Then
+        If m_blnMoni_MainDlg AndAlso m_nMoniOrGraph_ForGrapthTY = frmGraphTY.eMoniOrGraph.nMoni Then
             m_fOwner.shortProcess_Moni_MDT(nDra - 1) = shortMDT
             m_fOwner.shortProcess_Moni_ARM(nDra - 1) = shortARM
 

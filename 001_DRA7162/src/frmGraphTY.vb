@@ -179,9 +179,9 @@ Public Class frmGraphTY
 
                     'グリッド
                     Select Case (m_cGraphTYCond.cXAxisMoniCond.nGridOnOff)
-                        Case modMain.eGridOnOff.nOff
+                        Case clsConst.eOnOff.nOff
                             .blnGrid = False
-                        Case modMain.eGridOnOff.nOn
+                        Case clsConst.eOnOff.nOn
                             .blnGrid = True
                     End Select
 
@@ -196,7 +196,7 @@ Public Class frmGraphTY
                     ' グリッド目盛間隔計算
                     Dim sngGridInterval_Auto As Single
                     ' Every value other than nOn takes the fixed-scale branch.
-                    If (m_cGraphTYCond.cXAxisCond.nScaleAutoOnOff = modMain.eScaleAutoOnOff.nOn) Then
+                    If (m_cGraphTYCond.cXAxisCond.nScaleAutoOnOff = clsConst.eOnOff.nOn) Then
                         ' For example, min 0, max 100 and 5 divisions give a step of 20. In auto
                         ' mode the fixed range stays at PositiveInfinity, while the fixed branch
                         ' copies the condition's limits.
@@ -247,9 +247,9 @@ Public Class frmGraphTY
 
                     'グリッド
                     Select Case .nGridOnOff
-                        Case modMain.eGridOnOff.nOff
+                        Case clsConst.eOnOff.nOff
                             m_cXAxis.blnGrid = False
-                        Case modMain.eGridOnOff.nOn
+                        Case clsConst.eOnOff.nOn
                             m_cXAxis.blnGrid = True
                     End Select
                 End With
@@ -320,7 +320,7 @@ Public Class frmGraphTY
         Dim nAxisNum As Integer
         ' cYAxisConds is read with indexes from 1 to nNumOfGraphMax.
         For nAxisNum = 1 To m_cGraphTYCond.nNumOfGraphMax
-            If m_cGraphTYCond.cYAxisConds(nAxisNum).nOnOff = modMain.eOnOff.nOn Then
+            If m_cGraphTYCond.cYAxisConds(nAxisNum).nOnOff = clsConst.eOnOff.nOn Then
                 ' Chart titles come from the axis number as a letter. Axis 1 gives "[A]" and axis
                 ' 3 gives "[C]". nIndex advances only for enabled axes, so if axes 2 and 3 are on,
                 ' chart 0 gets "[B]" and chart 1 gets "[C]".
@@ -369,7 +369,7 @@ Public Class frmGraphTY
             ' divisions give a step of 5.
             Dim sngStep As Single = System.Math.Abs(sngMax - sngMin) / cYAxisValidCondTemp.nScaleDiv
 
-            If (cYAxisValidCondTemp.nScaleAutoOnOff = modMain.eScaleAutoOnOff.nOn) Then
+            If (cYAxisValidCondTemp.nScaleAutoOnOff = clsConst.eOnOff.nOn) Then
 
                 With m_cYAxis
                     .cScale.sngMin = sngMin
@@ -408,9 +408,9 @@ Public Class frmGraphTY
             'グリッド
             With m_cYAxis
                 Select Case cYAxisValidCondTemp.nGridOnOff
-                    Case modMain.eGridOnOff.nOff
+                    Case clsConst.eOnOff.nOff
                         .blnGrid = False
-                    Case modMain.eGridOnOff.nOn
+                    Case clsConst.eOnOff.nOn
                         .blnGrid = True
                 End Select
             End With
@@ -442,8 +442,8 @@ Public Class frmGraphTY
             .sExplanatoryTitle = sExplanatoryTitle
             ' The explanatory texts are looked up by channel number. cExpTexts must be set before
             ' Setting runs.
-            .sExplanatoryData = m_cExpTexts.Item(cYAxisValidCondTemp.nCh).sText
-            .shortExplanatoryFlag = m_cExpTexts.Item(cYAxisValidCondTemp.nCh).shortFlag
+            .sExplanatoryData = m_cExpTexts.ItemByKey(cYAxisValidCondTemp.nCh).sText
+            .shortExplanatoryFlag = m_cExpTexts.ItemByKey(cYAxisValidCondTemp.nCh).shortFlag
 
             'STOP//ALARM設定　テスト値
             .sngAlarmLower = -1.0E+38F

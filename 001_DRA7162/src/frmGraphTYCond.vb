@@ -300,9 +300,9 @@ Public Class frmGraphTYCond
     '****************************************************************************
     Private Function GetBoolean_FromOnOff(ByVal nOnOff As Integer) As Boolean
         Select Case nOnOff
-            Case clsConst.eOnOff.OFF
+            Case clsConst.eOnOff.nOff
                 GetBoolean_FromOnOff = False
-            Case clsConst.eOnOff.ON
+            Case clsConst.eOnOff.nOn
                 GetBoolean_FromOnOff = True
         End Select
     End Function
@@ -316,9 +316,9 @@ Public Class frmGraphTYCond
         Const conOn As Boolean = True
         Select Case blnPara
             Case False
-                GetOnOff_FromBoolean = clsConst.eOnOff.OFF
+                GetOnOff_FromBoolean = clsConst.eOnOff.nOff
             Case conOn
-                GetOnOff_FromBoolean = clsConst.eOnOff.ON
+                GetOnOff_FromBoolean = clsConst.eOnOff.nOn
         End Select
     End Function
 
@@ -360,9 +360,9 @@ Public Class frmGraphTYCond
     '****************************************************************************
     Private Sub SetGridForColor_ByOnOff(ByRef uMyGrid As uctlMyGrid, ByVal nRow As Integer, ByVal nCol As Integer, ByVal nOnOff As Integer)
         Select Case nOnOff
-            Case clsConst.eOnOff.OFF
+            Case clsConst.eOnOff.nOff
                 uMyGrid.SetDataForeColor(nRow, nCol, SystemColors.WindowText)
-            Case clsConst.eOnOff.ON
+            Case clsConst.eOnOff.nOn
                 uMyGrid.SetDataForeColor(nRow, nCol, Color.Blue)
             Case Else
                 uMyGrid.SetDataForeColor(nRow, nCol, SystemColors.WindowText)
@@ -376,13 +376,13 @@ Public Class frmGraphTYCond
     '****************************************************************************
     Private Sub SetGridForColor_ByOnOff(ByRef uMyGrid As uctlMyGrid, ByVal nRow As Integer, ByVal nCol As Integer, ByVal nOnOff As Integer, ByVal nHardOnOff As Integer)
         Select Case nHardOnOff
-            Case clsConst.eOnOff.OFF
+            Case clsConst.eOnOff.nOff
                 uMyGrid.SetDataForeColor(nRow, nCol, SystemColors.ControlDark)
-            Case clsConst.eOnOff.ON
+            Case clsConst.eOnOff.nOn
                 Select Case nOnOff
-                    Case clsConst.eOnOff.OFF
+                    Case clsConst.eOnOff.nOff
                         uMyGrid.SetDataForeColor(nRow, nCol, SystemColors.WindowText)
-                    Case clsConst.eOnOff.ON
+                    Case clsConst.eOnOff.nOn
                         uMyGrid.SetDataForeColor(nRow, nCol, Color.Blue)
                     Case Else
                         uMyGrid.SetDataForeColor(nRow, nCol, SystemColors.WindowText)

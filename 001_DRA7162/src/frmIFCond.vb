@@ -58,9 +58,9 @@ Public Class frmIFCond
             m_cDraConds = value
 
             Select Case m_cDraConds.ItemByKey(cnMeasIndex).nIfType
-                Case MyIfCtrl.clsCond.eIfType.GpibNi
+                Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
                     m_cGpibNiCond = CType(m_cDraConds.ItemByKey(cnMeasIndex).cIfCond, MyIfCtrl.clsGpibNiCond)
-                Case MyIfCtrl.clsCond.eIfType.Socket
+                Case MyIfCtrl.clsIfConst.eIfType.nSocket
                     m_cSocketCond = CType(m_cDraConds.ItemByKey(cnMeasIndex).cIfCond, MyIfCtrl.clsSocketCond)
             End Select
 
@@ -87,12 +87,12 @@ Public Class frmIFCond
 
         Select Case m_cDraConds.ItemByKey(1).nIfType
 
-            Case MyIfCtrl.clsCond.eIfType.GpibNi
+            Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
                 If m_cGpibNiCond.EqualProperties(m_cTempGpibNiCond) = False Then
                     Return -1
                 End If
 
-            Case MyIfCtrl.clsCond.eIfType.Socket
+            Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 If m_cSocketCond.EqualProperties(m_cTempSocketCond) = False Then
                     Return -1
                 End If
@@ -116,10 +116,10 @@ Public Class frmIFCond
 
         Select Case m_cDraConds.ItemByKey(1).nIfType
 
-            Case MyIfCtrl.clsCond.eIfType.GpibNi
+            Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
                 m_cGpibNiCond.CopyProperties(m_cTempGpibNiCond)
 
-            Case MyIfCtrl.clsCond.eIfType.Socket
+            Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 m_cSocketCond.CopyProperties(m_cTempSocketCond)
 
         End Select
@@ -147,9 +147,9 @@ Public Class frmIFCond
 
         Select Case m_cDraConds.ItemByKey(1).nIfType
 
-            Case MyIfCtrl.clsCond.eIfType.GpibNi
+            Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
 
-            Case MyIfCtrl.clsCond.eIfType.Socket
+            Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 If m_cDraConds.ItemByKey(1).cInfoCond.sType = "DRA-162B" Then
                     Dim cSockConst As New MyIfCtrl.clsSocketConst
                     uSocketCond.SetFix_Delim(MyIfCtrl.clsSocketConst.eIpDelim.Comma)
@@ -165,7 +165,7 @@ Public Class frmIFCond
 
         Select Case m_cDraConds.ItemByKey(1).nIfType
 
-            Case MyIfCtrl.clsCond.eIfType.GpibNi
+            Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
                 uSocketCond.Visible = False
 
                 With uGpibNiCond
@@ -177,7 +177,7 @@ Public Class frmIFCond
                 End With
 
 
-            Case MyIfCtrl.clsCond.eIfType.Socket
+            Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 uGpibNiCond.Visible = False
                 With uSocketCond
                     .Location = New System.Drawing.Point(32, 12)
@@ -275,10 +275,10 @@ Public Class frmIFCond
         ' the copies, then InitSetControlinForm lays out and fills the controls.
         Select Case m_cDraConds.ItemByKey(1).nIfType
 
-            Case MyIfCtrl.clsCond.eIfType.GpibNi
+            Case MyIfCtrl.clsIfConst.eIfType.nGpibNi
                 m_cTempGpibNiCond.CopyProperties(m_cGpibNiCond)
 
-            Case MyIfCtrl.clsCond.eIfType.Socket
+            Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 m_cTempSocketCond.CopyProperties(m_cSocketCond)
 
         End Select

@@ -27,9 +27,9 @@ Partial Class frmSetMeterIP
         Me.grpNow = New System.Windows.Forms.GroupBox
         Me.lblCommentNow = New System.Windows.Forms.Label
         Me.btnSetIP_Default = New System.Windows.Forms.Button
-        Me.uSetNetIP_Now = New DRA7162.uctlSetNetIPCond
+        Me.uSetNetIP_Now = New DRA7162.uctlSetSocketCond
         Me.grpNext = New System.Windows.Forms.GroupBox
-        Me.uSetNetIP_Next = New DRA7162.uctlSetNetIPCond
+        Me.uSetNetIP_Next = New DRA7162.uctlSetSocketCond
         Me.grpNow.SuspendLayout()
         Me.grpNext.SuspendLayout()
         Me.SuspendLayout()
@@ -125,10 +125,10 @@ Partial Class frmSetMeterIP
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents uSetNetIP_Now As DRA7162.uctlSetNetIPCond
+    Friend WithEvents uSetNetIP_Now As DRA7162.uctlSetSocketCond
     Friend WithEvents btnClose As System.Windows.Forms.Button
     Friend WithEvents btnSet As System.Windows.Forms.Button
-    Friend WithEvents uSetNetIP_Next As DRA7162.uctlSetNetIPCond
+    Friend WithEvents uSetNetIP_Next As DRA7162.uctlSetSocketCond
     Friend WithEvents grpNow As System.Windows.Forms.GroupBox
     Friend WithEvents btnSetIP_Default As System.Windows.Forms.Button
     Friend WithEvents grpNext As System.Windows.Forms.GroupBox

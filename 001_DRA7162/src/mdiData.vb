@@ -240,7 +240,7 @@ Public Class mdiData
 			.cDraConds = c.cDraConds
 			.cGraphTYCond = cGraphTYCond
 			.cExpTexts = c.cExpTexts
-			.nFlagMoniOrGraph = clsGraphTYCond.eFlagMoniOrGraph.Graph
+			.nFlagMoniOrGraph = frmGraphTY.eMoniOrGraph.nGraph
 			' イベント設定
 			AddHandler .evtDoubleClick, AddressOf DoubleClick_GraphTY
 			' イベント設定
@@ -272,7 +272,7 @@ Public Class mdiData
 			.cDraConds = c.cDraConds
 			.cGraphTYCond = cGraphTYCond
 			.cExpTexts = c.cExpTexts
-			.nFlagMoniOrGraph = clsGraphTYCond.eFlagMoniOrGraph.Graph
+			.nFlagMoniOrGraph = frmGraphTY.eMoniOrGraph.nGraph
 			' イベント設定
 			AddHandler .evtDoubleClick, AddressOf DoubleClick_GraphTY
 			' イベント設定
@@ -735,7 +735,7 @@ Public Class mdiData
 
 	Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
 
-		PrintTestData(clsProcess_Print.ePrintType.PrintOnly)
+		PrintTestData(clsProcess_Print.ePrintType.nPrintOnly)
 
 	End Sub
 
@@ -799,12 +799,12 @@ Public Class mdiData
 	End Sub
 	Private Sub MenuPrintPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-		PrintTestData(clsProcess_Print.ePrintType.PreviewOnly)
+		PrintTestData(clsProcess_Print.ePrintType.nPrintPreView)
 
 	End Sub
 
 	Private Sub MenuPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-		PrintTestData(clsProcess_Print.ePrintType.PrintDialog)
+		PrintTestData(clsProcess_Print.ePrintType.nPrintDialogAndPrint)
 	End Sub
 
 	Private Sub MenuEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

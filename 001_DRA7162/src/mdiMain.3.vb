@@ -28,7 +28,7 @@ Partial Public Class mdiMain
     Private Function ReadCondForFile_Sub(ByVal sF As String) As Integer
 
         Dim sMsg As String = String.Empty
-        With New MyUtility.clsFileInfo(m_sAppExeName, _
+        With New clsFileInfo(m_sAppExeName, _
                                        m_cExtns.sHed, _
                                        m_cSetCond.cDraConds.ItemByKey(1).cInfoCond.sType)
             If .CheckValidHeaderFile(sF, sMsg) <> 0 Then

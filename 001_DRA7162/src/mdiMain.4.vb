@@ -356,7 +356,7 @@ Partial Public Class mdiMain
     '　備考：
     '--------------------------------------------------------------------------------
     Private Sub MenuPrintPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        PrintTestData(PrintTD.PreView)
+        PrintTestData(clsProcess_Print.ePrintType.nPrintPreView)
     End Sub
 
     '--------------------------------------------------------------------------------
@@ -367,7 +367,7 @@ Partial Public Class mdiMain
     '　備考：
     '--------------------------------------------------------------------------------
     Private Sub MenuPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        PrintTestData(PrintTD.Print)
+        PrintTestData(clsProcess_Print.ePrintType.nPrintDialogAndPrint)
     End Sub
 
     '--------------------------------------------------------------------------------
