@@ -642,7 +642,7 @@ Public Class frmCal
         Select Case nCol
             Case eDataColIndex.nRange
                 ' Clicking steps to the next range and wraps to 0 after the last one.
-                Math.DivRem(cDraChCond.nRangeNum + 1, MyDraLibrary.clsConstDra.eRange.Count, nNextValue)
+                Math.DivRem(cDraChCond.nRangeNum + 1, MyDraLibrary.clsConstDra.eRange.nCount, nNextValue)
 
                 cDraChCond.nRangeNum = nNextValue
                 Me.CondChange(nRow, nCol, cDraChCond)
@@ -974,7 +974,7 @@ Public Class frmCal
 
     'Range
     Private Sub cMenuAddItem_Range(ByVal MenuItems As System.Windows.Forms.Menu.MenuItemCollection)
-        For index As Integer = 0 To MyDraLibrary.clsConstDra.eRange.Count - 1
+        For index As Integer = 0 To MyDraLibrary.clsConstDra.eRange.nCount - 1
             MenuItems.Add(New MenuItem(m_cConst.GetRangeString(index), New EventHandler(AddressOf Me.CMenuSelectRange)))
         Next
         MenuItems.Add(New MenuItem("-"))

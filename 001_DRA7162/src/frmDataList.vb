@@ -152,7 +152,7 @@ Public Class frmDataList
     End Sub
     Private Sub InitSetControlinForm_MyGrid()
         Dim cCommonCond As clsDraCommonCond
-        Dim cConst As clsConst
+        Dim cConst As MyDraLibrary.clsConst
         ' Row i (from 1) gets key i - 1 and the label start + i. With start 100, the first row
         ' reads "101".
         For i As Integer = 1 To m_cDatas.GetViewEndPoint - m_cDatas.GetViewStartPoint + 1
@@ -166,7 +166,7 @@ Public Class frmDataList
 
         ' Condition key 1 must exist; its sample clock sets the value format.
         cCommonCond = m_cDraConds.ItemByKey(1).cCommonCond
-        cConst = New clsConst
+        cConst = New MyDraLibrary.clsConst
         With cConst
             ' Zero decimal places gives an empty format string. Otherwise the format carries that
             ' many decimals. Only item key 0 is set.

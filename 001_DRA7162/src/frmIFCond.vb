@@ -152,7 +152,7 @@ Public Class frmIFCond
             Case MyIfCtrl.clsIfConst.eIfType.nSocket
                 If m_cDraConds.ItemByKey(1).cInfoCond.sType = "DRA-162B" Then
                     Dim cSockConst As New MyIfCtrl.clsSocketConst
-                    uSocketCond.SetFix_Delim(MyIfCtrl.clsSocketConst.eIpDelim.Comma)
+                    uSocketCond.SetFix_Delim(MyIfCtrl.clsSocketConst.eDelim.nCrLf)
                 End If
 
         End Select

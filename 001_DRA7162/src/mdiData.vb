@@ -373,14 +373,14 @@ Public Class mdiData
 			Case "DataList"
 				' データリスト
 				Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
-				OpenChildForm_DataLIst(m_cDataInfos.Item(sKey))
+				OpenChildForm_DataLIst(m_cDataInfos.ItemByKey(sKey))
 			Case "ExtractionGraphTY"
 				' 抽出
 				Dim nStartPoint As Integer = frmMe.uMyGraphAnyTY.nIndex_CursorBegin
 				Dim nEndPoint As Integer = frmMe.uMyGraphAnyTY.nIndex_CursorEnd
 				Dim c As clsDataInfo = Nothing
 				Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
-				Dim cRef As clsDataInfo = m_cDataInfos.Item(sKey)
+				Dim cRef As clsDataInfo = m_cDataInfos.ItemByKey(sKey)
 				SetDataInfo_ForExtractionGraphTY(c, cRef, nStartPoint, nEndPoint)
 				OpenChildForm_GraphTY(c)
 		End Select
@@ -398,7 +398,7 @@ Public Class mdiData
 		With frmTempGraphTYCond
 			.cGraphTYCond = fGraphTY.cGraphTYCond
 			.blnMoni_MainDlg = False
-			.cDraConds = m_cDataInfos.Item(sKey).cDraConds
+			.cDraConds = m_cDataInfos.ItemByKey(sKey).cDraConds
 			.cDraCtrls = Nothing
 			.blnXMoniSet = False
 			.Text = m_cLocRM.GetString("S004", Global_CI) & " - " & m_cLocRM.GetString("S002", Global_CI) & " - " & System.IO.Path.GetFileNameWithoutExtension(sKey)
@@ -462,7 +462,7 @@ Public Class mdiData
 					' file again adds another graph on the same data.
 					If m_cDataInfos.Count > 0 Then
 						' 二度目以降の処理
-						cDataInfo = m_cDataInfos.Item(sKey)
+						cDataInfo = m_cDataInfos.ItemByKey(sKey)
 						If cDataInfo Is Nothing Then
 							SetDataInfo(cDataInfo, sKey)
 						End If
@@ -625,7 +625,7 @@ Public Class mdiData
 		End If
 	End Sub
 	Private Sub Open_TestDataEdit(ByVal sKey As String)
-		Dim cDataInfo As clsDataInfo = m_cDataInfos.Item(sKey)
+		Dim cDataInfo As clsDataInfo = m_cDataInfos.ItemByKey(sKey)
 
 	End Sub
 
@@ -642,7 +642,7 @@ Public Class mdiData
 		End If
 
 		Dim myPrint As New clsProcess_Print
-		myPrint.cDataInfo = m_cDataInfos.Item(CType(f.Tag, clsChildTag).sKey)
+		myPrint.cDataInfo = m_cDataInfos.ItemByKey(CType(f.Tag, clsChildTag).sKey)
 		myPrint.cGraphTYCond = f.cGraphTYCond
 		myPrint.fOwner = Me
 		' Status text is routed through SetStringStatusLabel, which uses Invoke when called off

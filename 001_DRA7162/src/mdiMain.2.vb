@@ -364,9 +364,9 @@ Partial Public Class mdiMain
     Private Sub DispDataFileName()
         Select Case m_cEnvironPersonal.nDataFileNowOrNext
             Case 1
-                Me.Text() = m_sMeText() & " - " & m_cEnvironPersonal.sFileName() & m_cLocRM.GetString("S011", Global_CI)
+                Me.Text() = m_sMeText & " - " & m_cEnvironPersonal.sFileName() & m_cLocRM.GetString("S011", Global_CI)
             Case 0
-                Me.Text() = m_sMeText() & " - " & m_cEnvironPersonal.sFileName()
+                Me.Text() = m_sMeText & " - " & m_cEnvironPersonal.sFileName()
         End Select
 
     End Sub

@@ -29,6 +29,10 @@ Module modMain
     Private m_sTempPathFDT As String
     ''' <summary>日本語カルチャー</summary>
     Public Global_CI As System.Globalization.CultureInfo
+    ''' <summary>測定器の並び(条件コレクションの位置)</summary>
+    Friend Enum eLibID
+        DRA01 = 0
+    End Enum
 
     <STAThread()> _
     Sub Main()

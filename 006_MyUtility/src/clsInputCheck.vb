@@ -38,6 +38,16 @@ Public Class clsInputCheck
     End Function
 
     ''' <summary>
+    ''' decMin～decMaxのDecimal型の実数かどうかチェックする
+    ''' </summary>
+    Public Function Real(ByVal s As String, ByRef decValue As Decimal, ByVal decMin As Decimal, ByVal decMax As Decimal) As Integer
+        Dim dec As Decimal
+        If Not Decimal.TryParse(s, dec) OrElse dec < decMin OrElse dec > decMax Then Return -1
+        decValue = dec
+        Return 0
+    End Function
+
+    ''' <summary>
     ''' 係数のチェック：絶対値がsngNear～sngFarの実数(0は不可)
     ''' </summary>
     Public Function RealCoeff(ByVal s As String, ByRef sngValue As Single, ByVal sngNear As Single, ByVal sngFar As Single) As Integer
