@@ -1,0 +1,77 @@
+Imports System.IO
+Imports DRA7162
+
+Public Class DRA7162Tests
+
+    Private Shared Function TempXml() As String
+        Return Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+    End Function
+
+    <Fact>
+    Public Sub SettingsSurviveSaveAndLoad()
+        Dim sSet As String = TempXml(), sEnv As String = TempXml(), sPer As String = TempXml()
+        Try
+            Dim cSet As New clsSetCond With {.sXmlFileName = sSet}
+            cSet.cDraConds.ItemByKey(1).cCommonCond.nMemory = 1234
+            Assert.Equal(0, cSet.SaveXml())
+            ' Loading works out the recorder register values, so the loaded copy is saved and loaded again.
+            Dim cSetLoad As New clsSetCond With {.sXmlFileName = sSet}
+            Assert.Equal(0, cSetLoad.LoadXml())
+            cSetLoad.SaveXml()
+            Dim cSetReload As New clsSetCond With {.sXmlFileName = sSet}
+            Assert.Equal(0, cSetReload.LoadXml())
+            Assert.Equal(1234, cSetReload.cDraConds.ItemByKey(1).cCommonCond.nMemory)
+            Assert.True(cSetReload.EqualProperties(cSetLoad))
+
+            Dim cEnv As New clsEnviron With {.sXmlFileName = sEnv, .blnConnectOnStart = True, .nPanelWidth_Main = 321}
+            cEnv.cRect_Main.tRect = New Rectangle(10, 20, 640, 480)
+            cEnv.SaveXml()
+            Dim cEnvLoad As New clsEnviron With {.sXmlFileName = sEnv}
+            cEnvLoad.LoadXml()
+            Assert.True(cEnvLoad.EqualProperties(cEnv))
+            Assert.Equal(New Rectangle(10, 20, 640, 480), cEnvLoad.cRect_Main.tRect)
+
+            Dim cPer As New clsEnvironPersonal With {.sXmlFileName = sPer}
+            cPer.SetInit(Path.GetTempPath())
+            cPer.sFileName = "Test01"
+            cPer.SaveXml()
+            Dim cPerLoad As New clsEnvironPersonal With {.sXmlFileName = sPer}
+            cPerLoad.LoadXml()
+            Assert.True(cPerLoad.EqualProperties(cPer))
+            Assert.Equal("Test01", cPerLoad.sFileName)
+        Finally
+            For Each s As String In New String() {sSet, sEnv, sPer}
+                File.Delete(s)
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowBuildsItsMenusFromResMain()
+        modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
+        Dim cPer As New clsEnvironPersonal()
+        cPer.SetInit(Path.GetTempPath())
+        Dim f As New mdiMain()
+        Try
+            f.sMeText = "DRA7162"
+            f.cSetCond = New clsSetCond()
+            f.cEnviron = New clsEnviron()
+            f.cEnvironPersonal = cPer
+            f.sAppExeName = "DRA7162"
+            f.sTempPath = Path.GetTempPath()
+            f.sTempPathFDT = Path.GetTempPath()
+            f.cExtns = New clsExtns()
+            f.Show()
+            Dim sMenus As New List(Of String)
+            For Each t As ToolStripItem In f.MenuStrip.Items
+                sMenus.Add(t.Text)
+            Next
+            Assert.Equal(New String() {"ファイル(&F)", "表示(&V)", "測定(&M)", "その他(&O)", "ウィンドウ(&W)", "ヘルプ(&H)"}, sMenus.ToArray())
+            Assert.Equal("接続", f.btnConnect.Text)
+            Assert.Equal("チェック", f.btnCheck.Text)
+        Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+End Class
