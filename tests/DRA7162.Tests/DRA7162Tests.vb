@@ -46,21 +46,26 @@ Public Class DRA7162Tests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub MainWindowBuildsItsMenusFromResMain()
+    Private Shared Function NewMainWindow() As mdiMain
         modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
         Dim cPer As New clsEnvironPersonal()
         cPer.SetInit(Path.GetTempPath())
         Dim f As New mdiMain()
+        f.sMeText = "DRA7162"
+        f.cSetCond = New clsSetCond()
+        f.cEnviron = New clsEnviron()
+        f.cEnvironPersonal = cPer
+        f.sAppExeName = "DRA7162"
+        f.sTempPath = Path.GetTempPath()
+        f.sTempPathFDT = Path.GetTempPath()
+        f.cExtns = New clsExtns()
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub MainWindowBuildsItsMenusFromResMain()
+        Dim f As mdiMain = NewMainWindow()
         Try
-            f.sMeText = "DRA7162"
-            f.cSetCond = New clsSetCond()
-            f.cEnviron = New clsEnviron()
-            f.cEnvironPersonal = cPer
-            f.sAppExeName = "DRA7162"
-            f.sTempPath = Path.GetTempPath()
-            f.sTempPathFDT = Path.GetTempPath()
-            f.cExtns = New clsExtns()
             f.Show()
             Dim sMenus As New List(Of String)
             For Each t As ToolStripItem In f.MenuStrip.Items
@@ -70,6 +75,30 @@ Public Class DRA7162Tests
             Assert.Equal("接続", f.btnConnect.Text)
             Assert.Equal("チェック", f.btnCheck.Text)
         Finally
+            f.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>Closing a dialog releases its icon (DestroyIcon); the main window's image lists must survive it.</summary>
+    <Fact>
+    Public Sub VersionDialogOpensAgainAfterClosing()
+        Dim f As mdiMain = NewMainWindow()
+        Dim sTitles As New List(Of String)
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each o As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                   If o.Modal Then sTitles.Add(o.Text) : o.Close()
+                               Next
+                           End Sub
+        Try
+            f.Show()
+            Dim menuVersion As ToolStripItem = CType(f.MenuStrip.Items(5), ToolStripMenuItem).DropDownItems(0)
+            t.Start()
+            menuVersion.PerformClick()
+            menuVersion.PerformClick()
+            Assert.Equal(New String() {"バージョン情報", "バージョン情報"}, sTitles.ToArray())
+        Finally
+            t.Dispose()
             f.Dispose()
         End Try
     End Sub
