@@ -20,6 +20,7 @@ Public Class clsProcessM_Meas
 
     Friend Event evtEnd(sender As Object, sMsg As String, nMeasMemory As Integer)
     Friend Event evtMeasMemory(sender As Object, nData As Integer)
+    Friend Event evtMeasStop(sender As Object)
 
     ''' <summary>
     ''' 処理開始
@@ -83,6 +84,7 @@ Public Class clsProcessM_Meas
                 System.Threading.Thread.Sleep(20)
 
             Loop
+            RaiseEvent evtMeasStop(Me)
 
             'TTMコマンドにて測定時間取得
             m_cDraCond.cCommonCond.dateDT = m_cDraCtrl.GetTTM()

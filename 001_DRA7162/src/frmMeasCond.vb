@@ -1991,6 +1991,7 @@ Public Class frmMeasCond
             If m_cDraCtrls.ItemByKey(1).blnConnect = True Then
                 SetDra()
             Else
+                Me.Enabled = True
                 Me.Close()
             End If
         End If
@@ -2536,6 +2537,7 @@ Public Class frmMeasCond
     Private Sub End_Moni_SetForm()
         ' Any reported error closes the interfaces of all units before the dialog closes.
         If DispMessageBox(m_sProcessName) <> 0 Then m_cDraCtrls.CloseIf()
+        Me.Enabled = True   ' Mono closes no disabled form (btnOk_Click disabled it)
         Me.Close()
     End Sub
 
@@ -2624,6 +2626,7 @@ Public Class frmMeasCond
     End Sub
     Private Sub End_SetDra_SetForm()
         If DispMessageBox(m_sProcessName) <> 0 Then m_cDraCtrls.CloseIf()
+        Me.Enabled = True   ' Mono closes no disabled form (btnOk_Click disabled it)
         Me.Close()
     End Sub
 

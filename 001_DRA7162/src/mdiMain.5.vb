@@ -295,6 +295,7 @@ Partial Public Class mdiMain
                 .cDraCond = m_cSetCond.cDraConds.ItemByKey(i + 1)
                 AddHandler .evtEnd, AddressOf End_Meas
                 AddHandler .evtMeasMemory, AddressOf DispMeasMemory
+                AddHandler .evtMeasStop, AddressOf Meas_Stop
                 .Start(sTrgCommand(i))
             End With
         Next

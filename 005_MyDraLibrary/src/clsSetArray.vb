@@ -149,7 +149,7 @@ Public Class clsSetArray
         nNum = m_nCountRest_RecvFDT + nCount
         ' Rounds down to a multiple, so m_nSize_OneScanFDT must be nonzero. Example: scan 100,
         ' kept 30, nCount 250: 280 bytes, 200 out, 80 kept.
-        Dim nSize As Integer = nNum \ m_nSize_OneScanFDT * m_nSize_OneScanFDT
+        Dim nSize As Integer = (nNum \ m_nSize_OneScanFDT) * m_nSize_OneScanFDT
         ReDim bytRecvFDT(nNum - 1)
         Array.Copy(m_bytRest_RecvFDT, 0, bytRecvFDT, 0, m_nCountRest_RecvFDT)
         Array.Copy(bytRecv, 0, bytRecvFDT, m_nCountRest_RecvFDT, nCount)

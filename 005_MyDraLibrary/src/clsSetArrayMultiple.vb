@@ -19,7 +19,7 @@ Public Class clsSetArrayMultiple
         nNum = m_nCountRest + nCount
         ' nMultipleNum must be nonzero. Bytes past the last whole multiple are kept for the next
         ' call.
-        Dim nSize As Integer = nNum \ m_nMultipleNum * m_nMultipleNum
+        Dim nSize As Integer = (nNum \ m_nMultipleNum) * m_nMultipleNum
         ReDim bytOut(nNum - 1)
         Array.Copy(m_bytRest, 0, bytOut, 0, m_nCountRest)
         Array.Copy(bytIn, 0, bytOut, m_nCountRest, nCount)
