@@ -434,6 +434,8 @@ Public Class clsProcessM_SetDraDataFDT_OnMeasFDT
 
                 '2017/07/10 for FDT Naive
                 cFiles = cDir.GetFiles("*" & m_cExtns.sMarkFdt & 1.ToString("00"))
+                ' Name order as NTFS gives it, so the END marker comes last under Mono too.
+                Array.Sort(cFiles, Function(a, b) String.Compare(a.Name, b.Name, StringComparison.OrdinalIgnoreCase))
 
                 If cFiles.Length = 0 Then Exit Do
 

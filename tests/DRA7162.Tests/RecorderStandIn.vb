@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Test helper: runs the recorder stand-in (stubs/DraRecorder) as its own process on free
-''' loopback ports and ends it on Dispose. nPort(i) is unit i+1's port.
+''' loopback ports (unit 1 on nFirstPort if given) and ends it on Dispose. nPort(i) is unit i+1's port.
 ''' </summary>
 Public Class RecorderStandIn
     Implements IDisposable
@@ -10,8 +10,8 @@ Public Class RecorderStandIn
     Private ReadOnly m_cProcess As Process
     Public ReadOnly nPort As New List(Of Integer)
 
-    Public Sub New(Optional ByVal nNumOfUnit As Integer = 1)
-        Dim cInfo As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DraRecorder.exe") & """" & String.Concat(Enumerable.Repeat(" 0", nNumOfUnit)))
+    Public Sub New(Optional ByVal nNumOfUnit As Integer = 1, Optional ByVal nFirstPort As Integer = 0)
+        Dim cInfo As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DraRecorder.exe") & """ " & nFirstPort & String.Concat(Enumerable.Repeat(" 0", nNumOfUnit - 1)))
         cInfo.UseShellExecute = False
         cInfo.RedirectStandardOutput = True
         m_cProcess = Process.Start(cInfo)
