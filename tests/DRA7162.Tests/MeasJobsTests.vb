@@ -54,7 +54,7 @@ Public Class MeasJobsTests
     End Function
 
     ''' <summary>Settings saved and loaded as at start: channels 1 and 2 on, the stand-in's port.</summary>
-    Private Function NewSetCond(ByVal nPort As Integer, ByVal sngClock As Single, ByVal nMemory As Integer, ByVal nFreeRunMemory As Integer) As clsSetCond
+    Private Function NewSetCond(ByVal nPort As Integer, ByVal sngClock As Single, ByVal nMemory As Integer, ByVal nFreeRunMemory As Integer, Optional ByVal aCh1 As Action(Of MyDraLibrary.clsDraChCond) = Nothing) As clsSetCond
         Dim cSet As New clsSetCond With {.sXmlFileName = Path.Combine(m_sDir, "SetCond.xml")}
         With cSet.cDraConds.ItemByKey(1)
             CType(.cIfCond, MyIfCtrl.clsSocketCond).sHostIP = "127.0.0.1"
@@ -65,6 +65,7 @@ Public Class MeasJobsTests
             For Each c As MyDraLibrary.clsDraChCond In .cDraChConds.GetValueList()
                 c.nOnOff = If(c.nCh <= 2, 1, 0)
             Next
+            If aCh1 IsNot Nothing Then aCh1(.cDraChConds.ItemByKey(1))
         End With
         cSet.SaveXml()
         Dim cLoad As New clsSetCond With {.sXmlFileName = cSet.sXmlFileName}
@@ -129,6 +130,30 @@ Public Class MeasJobsTests
                     If i < sDats.Length - 1 Then Assert.Equal(100 * 2 * 2, nLen) Else Assert.InRange(nLen, 4, 100 * 2 * 2)
                 Next
                 Assert.Contains("NUM_SAMPS 100", File.ReadAllText(Path.ChangeExtension(sDats(0), ".hed")))
+                Assert.Empty(m_lstBox)
+            Finally
+                f.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataTriggerNotMetIsCancelledBySecondPress()
+        Using r As New RecorderStandIn()
+            ' Channel 1 triggers above 30000, which its input never reaches.
+            Dim cSet As clsSetCond = NewSetCond(r.nPort(0), 1, 300, 50000, Sub(c)
+                                                                                c.nDTrgOnOff = 1
+                                                                                c.nDTrgTypeNum = 1
+                                                                                c.sngDTrgLevel = 30000
+                                                                            End Sub)
+            Dim f As mdiMain = NewConnectedMainWindow(cSet, New clsEnvironPersonal())
+            Try
+                Dim sIdle As String = f.btnDataTrg.Text
+                f.btnDataTrg.PerformClick()
+                Assert.False(Pump(Function() f.btnDataTrg.Text = sIdle, 1))
+                f.btnDataTrg.PerformClick()
+                Assert.True(Pump(Function() f.btnDataTrg.Text = sIdle AndAlso f.btnDataTrg.Enabled))
+                Assert.Empty(DataFiles())
                 Assert.Empty(m_lstBox)
             Finally
                 f.Dispose()
