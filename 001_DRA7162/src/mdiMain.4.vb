@@ -243,6 +243,8 @@ Partial Public Class mdiMain
         menuOther.DropDownItems.Add(New ToolStripSeparator)
         menuOther.DropDownItems.Add(menuReadCondForFile)
         menuOther.DropDownItems.Add(menuReadDataForDra)
+        menuOther.DropDownItems.Add(menuReadDataForFreeRunTemp)
+        menuOther.DropDownItems.Add(menuClearFreeRunTempFile)
         menuOther.DropDownItems.Add(New ToolStripSeparator)
         menuOther.DropDownItems.Add(menuAlarmCancel)
 
