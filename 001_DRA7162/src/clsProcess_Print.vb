@@ -180,7 +180,8 @@ Public Class clsProcess_Print
     Private Sub Pd_BeginPrintTestData(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
         Dim pd As PrintDocument = CType(sender, PrintDocument) '印刷ドキュメント
         '印刷中/プレビュー中にハンドラを追加
-        Select Case e.PrintAction
+        ' Mono reports every job as PrintToFile, so the document's controller tells preview from print.
+        Select Case If(pd.PrintController.IsPreview, PrintAction.PrintToPreview, PrintAction.PrintToPrinter)
             Case PrintAction.PrintToPrinter
                 RaiseEvent evtSetStringStatusLabel(Me, "印刷中")
                 ' AddressOf binds to the current m_cPrTestData, which stays the same until
@@ -200,7 +201,7 @@ Public Class clsProcess_Print
     Private Sub Pd_EndPrintTestData(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs)
         Dim pd As PrintDocument = CType(sender, PrintDocument) 'PrintDocumentオブジェクト
         '印刷中/プレビュー中のハンドラを削除
-        Select Case e.PrintAction
+        Select Case If(pd.PrintController.IsPreview, PrintAction.PrintToPreview, PrintAction.PrintToPrinter)
             Case PrintAction.PrintToPrinter
                 RemoveHandler pd.PrintPage, AddressOf m_cPrTestData.pd_PrinterTestData
             Case PrintAction.PrintToPreview

@@ -75,6 +75,8 @@ Public Class clsDraFileData
             ' until this or sExtnTempInt16 is set again. Channel order in the merged file follows
             ' the array order GetFiles returns.
             m_cFis = m_cDi.GetFiles("*" & m_sExtnTempInt16)
+            ' Channel files are named by channel number ("001.bin" ...); Mono lists a folder unsorted.
+            Array.Sort(m_cFis, Function(a, b) String.CompareOrdinal(a.Name, b.Name))
 
         End Set
     End Property
@@ -94,6 +96,7 @@ Public Class clsDraFileData
             ' The rescan uses m_sTempPath, so sTempPath must be set before this property.
             ' Otherwise DirectoryInfo gets Nothing and throws.
             m_cFis = m_cDi.GetFiles("*" & m_sExtnTempInt16)
+            Array.Sort(m_cFis, Function(a, b) String.CompareOrdinal(a.Name, b.Name))
 
         End Set
     End Property
