@@ -54,6 +54,8 @@ Public Class clsFileDialog
            cFileDialog.InitialDirectory = sP
            cFileDialog.Filter = "*" & sExtn & "|" & ";*" & sExtn
            cFileDialog.FilterIndex = 2
+           ' Mono takes the added extension only from here (Windows from the filter); FileNameSet cuts at the last ".".
+           cFileDialog.DefaultExt = sExtn
            cFileDialog.Title = sTitle
            cFileDialog.RestoreDirectory = True
            cFileDialog.OverwritePrompt = blnOverwritePrompt
