@@ -13,33 +13,42 @@ Public Class FileJobsTests
         Return o.GetType().GetMethod(sName, Flags).Invoke(o, args)
     End Function
 
-    ''' <summary>
-    ''' Writes rec.hed / rec.dat into a new folder the way a measurement does: the header from
-    ''' clsDraFileHeader, the data merged by clsDraFileData from the channel file 001.bin
-    ''' (only CH1 on; CH1 named "LOAD" in kN).
-    ''' </summary>
-    Private Shared Function WriteRecording(ByVal nValues As Short(), Optional cConds As clsDraCondCollection = Nothing) As String
+    Private Shared Function NewDir() As String
+        Dim s As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(s)
+        Return s
+    End Function
+
+    ''' <summary>Conditions with CH1 "LOAD" (kN) and CH2 on, the other channels off, nMemory samples.</summary>
+    Private Shared Function NewConds(nMemory As Integer) As clsDraCondCollection
         modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
-        If cConds Is Nothing Then
-            cConds = New clsSetCond().cDraConds
-            With cConds(1)
-                For ch As Integer = 2 To 16
-                    .cDraChConds(ch).nOnOff = 0
-                Next
-                .cDraChConds(1).sName = "LOAD" : .cDraChConds(1).sUnit = "kN"
-                .cCommonCond.nMeasMemory = nValues.Length
-                .SetValidChConds()
-            End With
-        End If
-        Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Dim c As clsDraCondCollection = New clsSetCond().cDraConds
+        With c(1)
+            For ch As Integer = 3 To 16
+                .cDraChConds(ch).nOnOff = 0
+            Next
+            .cDraChConds(1).sName = "LOAD" : .cDraChConds(1).sUnit = "kN"
+            .cCommonCond.nMeasMemory = nMemory
+            .SetValidChConds()
+        End With
+        Return c
+    End Function
+
+    ''' <summary>
+    ''' Writes sDir\rec.hed and rec.dat the way a measurement does: the header by clsDraFileHeader,
+    ''' the data merged by clsDraFileData from the channel files 001.bin (CH1) and 002.bin (CH2).
+    ''' </summary>
+    Private Shared Function WriteRecording(sDir As String, nCh1 As Short(), nCh2 As Short(), Optional cConds As clsDraCondCollection = Nothing) As String
         Dim sTmp As String = Path.Combine(sDir, "tmp")
         Directory.CreateDirectory(sTmp)
-        Dim b(nValues.Length * 2 - 1) As Byte
-        Buffer.BlockCopy(nValues, 0, b, 0, b.Length)
-        File.WriteAllBytes(Path.Combine(sTmp, "001.bin"), b)
+        For Each t In {Tuple.Create("002.bin", nCh2), Tuple.Create("001.bin", nCh1)}
+            Dim b(t.Item2.Length * 2 - 1) As Byte
+            Buffer.BlockCopy(t.Item2, 0, b, 0, b.Length)
+            File.WriteAllBytes(Path.Combine(sTmp, t.Item1), b)
+        Next
         Dim sDat As String = Path.Combine(sDir, "rec.dat")
         Dim h As New clsDraFileHeader(".hed", "DRA7162", "1.0.0.0")
-        h.SaveHeader(sDat, h.GetHeaderString(sDat, cConds))
+        h.SaveHeader(sDat, h.GetHeaderString(sDat, If(cConds, NewConds(nCh1.Length))))
         Dim d As New clsDraFileData With {.sTempPath = sTmp, .sExtnTempInt16 = ".bin", .sExtnData = ".dat"}
         d.SaveData(sDat)
         Directory.Delete(sTmp, True)
@@ -48,31 +57,122 @@ Public Class FileJobsTests
 
     ''' <summary>File > data: mdiData reads a recording (SetDataInfo) as its graph and list show it.</summary>
     Private Shared Function LoadDataInfo(sDat As String) As clsDataInfo
-        Dim f As New mdiData With {.sTempPath = Path.Combine(Path.GetDirectoryName(sDat), "tmp"), .cExtns = New clsExtns()}
-        Dim c As clsDataInfo = Nothing
-        Dim args As Object() = {c, sDat}
+        Dim f As New mdiData With {.sTempPath = Path.Combine(Path.GetDirectoryName(sDat), "sng"), .cExtns = New clsExtns()}
+        Dim args As Object() = {Nothing, sDat}
         CallPrivate(f, "SetDataInfo", args)
         f.Dispose()
         Return CType(args(0), clsDataInfo)
     End Function
 
+    ''' <summary>While running, presses "Yes" or "OK" on every modal box (message boxes) that opens.</summary>
+    Private Shared Function AcceptBoxes() As Timer
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each o As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                   If o.Modal Then
+                                       For Each b As Button In o.Controls.OfType(Of Button)()
+                                           If b.Text = "Yes" OrElse b.Text = "OK" Then b.PerformClick() : Exit For
+                                       Next
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
     <Fact>
-    Public Sub DataWindowReadsTheRecordedValues()
-        Dim sDat As String = WriteRecording(New Short() {100, -200, 300})
+    Public Sub IfCondRefusesAPortOutsideItsRangeAndTakesOneInside()
+        Dim cConds As clsDraCondCollection = NewConds(1)
+        Dim cSock As MyIfCtrl.clsSocketCond = CType(cConds(1).cIfCond, MyIfCtrl.clsSocketCond)
+        Dim cCtrls As New clsDraCtrlCollection()
+        Dim cCtrl As New clsDra162BCtrl With {.blnConnect = False, .cConstDra = New clsConstDra162B()}
+        cCtrl.SetCond(cSock)
+        cCtrls.Add(1, cCtrl)
+        Dim nChanged As Integer = 0
+        Dim f As New frmIFCond With {.cEnviron = New clsEnviron(), .cDraConds = cConds, .cDraCtrls = cCtrls}
+        AddHandler f.evtChange, Sub() nChanged += 1
+        Dim t As Timer = AcceptBoxes()
         Try
-            Dim c As clsDataInfo = LoadDataInfo(sDat)
-            Dim sng() As Single = Nothing
-            c.cDatas.GetDataArrayByKey(1, sng)
-            Assert.Equal(New Single() {100, -200, 300}, sng.Take(3))
+            f.Show()
+            f.uSocketCond.txtPort.Text = "49999"
+            CallPrivate(f.uSocketCond, "InputCheckTextBox", f.uSocketCond.txtPort)
+            f.btnOk.PerformClick()
+            Assert.Equal(0, nChanged)
+            Assert.True(f.Visible)
+            f.uSocketCond.txtPort.Text = "50717"
+            CallPrivate(f.uSocketCond, "InputCheckTextBox", f.uSocketCond.txtPort)
+            f.btnOk.PerformClick()
+            Assert.Equal(1, nChanged)
+            Assert.Equal(50717, cSock.nPortNumber)
+        Finally
+            t.Dispose()
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FileConvWritesTheRecordingAsCsv()
+        Dim sDir As String = NewDir()
+        Try
+            WriteRecording(sDir, New Short() {100, -200, 300}, New Short() {7, 8, 9})
+            Dim cPer As New clsEnvironPersonal()
+            cPer.SetInit(sDir)
+            cPer.sPath_FileConvDat = sDir : cPer.sPath_FileConvCsv = sDir
+            Dim f As New frmFileConv With {.cEnvironPersonal = cPer, .cExtns = New clsExtns(), .sAppExeName = "DRA7162", .cSetCond = New clsSetCond()}
+            f.Show()
+            f.lvSource.Items(0).Checked = True
+            f.btnConv.PerformClick()
+            Dim tEnd As Date = Date.Now.AddSeconds(20)
+            Do Until f.Enabled OrElse Date.Now > tEnd
+                Application.DoEvents()
+            Loop
+            f.Dispose()
+            Dim sLines As String() = File.ReadAllLines(Path.Combine(sDir, "rec.csv"))
+            Assert.Equal({"TIME,CH.1,CH.2", "(Sec.),LOAD,CH2", "0.000,100,7", "0.001,-200,8", "0.002,300,9"}, sLines.Skip(sLines.Length - 5))
+        Finally
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DataWindowReadsEachChannelOfTheRecording()
+        Dim sDir As String = NewDir()
+        Try
+            Dim c As clsDataInfo = LoadDataInfo(WriteRecording(sDir, New Short() {100, -200, 300}, New Short() {7, 8, 9}))
+            Dim sng1() As Single = Nothing, sng2() As Single = Nothing
+            c.cDatas.GetDataArrayByKey(1, sng1)
+            c.cDatas.GetDataArrayByKey(2, sng2)
+            Assert.Equal(New Single() {100, -200, 300}, sng1.Take(3))
+            Assert.Equal(New Single() {7, 8, 9}, sng2.Take(3))
             Assert.Equal("LOAD", c.cDraConds(1).cDraChConds(1).sName)
         Finally
-            Directory.Delete(Path.GetDirectoryName(sDat), True)
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GraphCondRefusesAnEmptyScaleAndHandsOnAValidOne()
+        Dim cGraph As New clsGraphTYCond()
+        Dim nChanged As Integer = 0
+        Dim f As New frmGraphTYCond With {.cGraphTYCond = cGraph, .cDraConds = NewConds(1), .cDraCtrls = Nothing, .blnMoni_MainDlg = False, .blnXMoniSet = False}
+        AddHandler f.evtChange, Sub() nChanged += 1
+        Try
+            f.Show()
+            Const nScaleMax As Integer = 5
+            CallPrivate(f, "InputCheck", 0, nScaleMax, "")
+            Assert.Equal(cGraph.cYAxisConds(1).sngScaleMax.ToString(), f.uMyGrid.GetText(0, nScaleMax))
+            CallPrivate(f, "InputCheck", 0, nScaleMax, "123.5")
+            f.btnOk.PerformClick()
+            Assert.Equal(1, nChanged)
+            Assert.Equal(123.5F, cGraph.cYAxisConds(1).sngScaleMax)
+        Finally
+            f.Dispose()
         End Try
     End Sub
 
     <Fact>
     Public Sub PrintTestDataRendersOnePagePerShownYAxis()
-        Dim sDat As String = WriteRecording(New Short() {100, -200, 300})
+        Dim sDir As String = NewDir()
         Try
             Dim cGraph As New clsGraphTYCond()
             For i As Integer = 1 To 3
@@ -80,7 +180,7 @@ Public Class FileJobsTests
                 cGraph.cYAxisConds(i).nCh = 1
             Next
             cGraph.SetYAxisValidConds()
-            Dim cPrint As New clsPrintTestData With {.cDataInfo = LoadDataInfo(sDat), .cGraphTYCond = cGraph}
+            Dim cPrint As New clsPrintTestData With {.cDataInfo = LoadDataInfo(WriteRecording(sDir, New Short() {100, -200, 300}, New Short() {7, 8, 9})), .cGraphTYCond = cGraph}
             Dim ctl As New PreviewPrintController()
             Using pd As New PrintDocument With {.PrintController = ctl}
                 pd.DefaultPageSettings.Landscape = True
@@ -89,7 +189,82 @@ Public Class FileJobsTests
             End Using
             Assert.Equal(3, ctl.GetPreviewPageInfo().Length)
         Finally
-            Directory.Delete(Path.GetDirectoryName(sDat), True)
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    Private Shared Function NewMainWindow(sDir As String) As mdiMain
+        Dim cPer As New clsEnvironPersonal With {.sXmlFileName = Path.Combine(sDir, "EnvironPersonal.xml")}
+        cPer.SetInit(sDir)
+        Dim f As New mdiMain()
+        f.sMeText = "DRA7162"
+        f.cSetCond = New clsSetCond With {.sXmlFileName = Path.Combine(sDir, "SetCond.xml")}
+        f.cEnviron = New clsEnviron With {.sXmlFileName = Path.Combine(sDir, "EnvironCond.xml")}
+        f.cEnvironPersonal = cPer
+        f.sAppExeName = "DRA7162"
+        f.sTempPath = Path.Combine(sDir, "Temp")
+        f.cExtns = New clsExtns()
+        f.sTempPathFDT = Path.Combine(sDir, "TempFDT")
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub ReadCondForFileRestoresTheConditionsOfADataFile()
+        Dim sDir As String = NewDir()
+        Dim f As mdiMain = NewMainWindow(sDir)
+        Try
+            Dim cFile As clsDraCondCollection = NewConds(3)
+            cFile(1).cCommonCond.nMemory = 3
+            Dim sHed As String = Path.ChangeExtension(WriteRecording(sDir, New Short() {1, 2, 3}, New Short() {4, 5, 6}, cFile), ".hed")
+            f.Show()
+            Assert.Equal(0, CInt(CallPrivate(f, "ReadCondForFile_Sub", sHed)))
+            Dim cSaved As New clsSetCond With {.sXmlFileName = Path.Combine(sDir, "SetCond.xml")}
+            cSaved.LoadXml()
+            Assert.Equal("LOAD", cSaved.cDraConds(1).cDraChConds(1).sName)
+            Assert.Equal(0, cSaved.cDraConds(1).cDraChConds(3).nOnOff)
+            Assert.Equal(3, cSaved.cDraConds(1).cCommonCond.nMemory)
+        Finally
+            f.Dispose()
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ClearFreeRunTempFileDeletesTheMonitorFolder()
+        Dim sDir As String = NewDir()
+        Dim f As mdiMain = NewMainWindow(sDir)
+        Dim t As Timer = AcceptBoxes()
+        Try
+            Dim sFdt As String = Path.Combine(sDir, "TempFDT")
+            Directory.CreateDirectory(sFdt)
+            File.WriteAllText(Path.Combine(sFdt, "1.U01"), "")
+            File.WriteAllText(Path.Combine(sFdt, "Temp.hed"), "")
+            f.Show()
+            CallPrivate(f, "ClearFreeRunTempFile")
+            Assert.False(Directory.Exists(sFdt))
+        Finally
+            t.Dispose()
+            f.Dispose()
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub QuitSavesTheMainWindowLayout()
+        Dim sDir As String = NewDir()
+        Dim f As mdiMain = NewMainWindow(sDir)
+        Dim t As Timer = AcceptBoxes()
+        Try
+            f.Show()
+            f.Bounds = New Rectangle(12, 34, 900, 600)
+            CType(f.MenuStrip.Items(0), ToolStripMenuItem).DropDownItems(13).PerformClick()
+            Dim cEnv As New clsEnviron With {.sXmlFileName = Path.Combine(sDir, "EnvironCond.xml")}
+            cEnv.LoadXml()
+            Assert.Equal(New Rectangle(12, 34, 900, 600), cEnv.cRect_Main.tRect)
+        Finally
+            t.Dispose()
+            f.Dispose()
+            Directory.Delete(sDir, True)
         End Try
     End Sub
 
