@@ -1,6 +1,12 @@
 Imports System.IO
 Imports DRA7162
 
+''' <summary>Runs on its own: the main window's message loops do not share Mono's display with other tests.</summary>
+<CollectionDefinition("MainWindow", DisableParallelization:=True)>
+Public Class MainWindowCollection
+End Class
+
+<Collection("MainWindow")>
 Public Class DRA7162Tests
 
     Private Shared Function TempXml() As String
@@ -100,6 +106,49 @@ Public Class DRA7162Tests
         Finally
             t.Dispose()
             f.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The program started (under a name of its own, so its folders are new) with only the shared
+    ''' EnvironCond.xml there: that file is read and left as it is, SetCond.xml and the personal
+    ''' EnvironCond.xml are written.
+    ''' </summary>
+    <Fact>
+    Public Sub StartReadsTheSettingsThereAndWritesTheMissingOnes()
+        Dim sName As String = "DRA7162T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim sBin As String = Path.GetDirectoryName(New Uri(GetType(mdiMain).Assembly.CodeBase).LocalPath)
+        Dim sRun As String = Path.Combine(Path.GetTempPath(), sName)
+        Dim sShared As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RENRENIA", sName)
+        Dim sEnv As String = Path.Combine(sShared, "EnvironCond.xml")
+        Dim sUserEnv As String = Path.Combine(sRun, ".config", "RENRENIA", sName, "EnvironCond.xml")
+        Directory.CreateDirectory(sRun)
+        For Each s As String In Directory.GetFiles(sBin)
+            File.Copy(s, Path.Combine(sRun, Path.GetFileName(s).Replace("DRA7162.exe", sName & ".exe")))
+        Next
+        Directory.CreateDirectory(sShared)
+        Dim cEnv As New clsEnviron With {.sXmlFileName = sEnv}
+        cEnv.cRect_Main.tRect = New Rectangle(10, 20, 700, 500)
+        cEnv.SaveXml()
+        Dim sEnvText As String = File.ReadAllText(sEnv)
+
+        Dim psi As New ProcessStartInfo("mono", Path.Combine(sRun, sName & ".exe")) With {.UseShellExecute = False}
+        psi.EnvironmentVariables("HOME") = sRun
+        Dim p As Process = Process.Start(psi)
+        Try
+            Dim tEnd As Date = Date.Now.AddSeconds(30)
+            Do Until File.Exists(sUserEnv) OrElse Date.Now > tEnd OrElse p.HasExited
+                Threading.Thread.Sleep(100)
+            Loop
+            Threading.Thread.Sleep(500)
+            Assert.True(File.Exists(Path.Combine(sShared, "SetCond.xml")))
+            Assert.True(File.Exists(sUserEnv))
+            Assert.Equal(sEnvText, File.ReadAllText(sEnv))
+        Finally
+            If Not p.HasExited Then p.Kill()
+            p.WaitForExit(5000)
+            Directory.Delete(sShared, True)
+            Directory.Delete(sRun, True)
         End Try
     End Sub
 
