@@ -259,7 +259,7 @@ Public Class frmCal
     ''' </summary>
     Private Sub SetMyData(ByVal nStep As Integer)
         Dim cDraChCond As MyDraLibrary.clsDraChCond
-        cDraChCond = m_cTempChConds(nStep - 1)
+        cDraChCond = m_cTempChConds.Item(nStep - 1)
         SetDraCal(cDraChCond)
 
         m_cHeaders.SetInit(nStep, True)
@@ -436,7 +436,7 @@ Public Class frmCal
         Dim sngValue As Single
         Dim cInputCheck As New MyUtility.clsInputCheck()
 
-        Dim cDraChCond As MyDraLibrary.clsDraChCond = Me.m_cTempChConds(nRow)
+        Dim cDraChCond As MyDraLibrary.clsDraChCond = Me.m_cTempChConds.Item(nRow)
         Select Case nCol
             ' Range numbers 0 to 6 are accepted. A change also recalculates and redisplays the
             ' dependent calibration columns.
@@ -637,7 +637,7 @@ Public Class frmCal
 
         Dim nNextValue As Integer
 
-        Dim cDraChCond As MyDraLibrary.clsDraChCond = Me.m_cTempChConds(nRow)
+        Dim cDraChCond As MyDraLibrary.clsDraChCond = Me.m_cTempChConds.Item(nRow)
 
         Select Case nCol
             Case eDataColIndex.nRange
@@ -959,7 +959,7 @@ Public Class frmCal
         ' The choice applies to each row from the current row to the selection end. Channels that
         ' are switched off are skipped.
         For nRow As Integer = uGrid.nRow To uGrid.nRowSel
-            cChCond = Me.m_cTempChConds(nRow)
+            cChCond = Me.m_cTempChConds.Item(nRow)
 
             If cChCond.nOnOff = 1 Then
                 Select Case uGrid.nCol
@@ -989,7 +989,7 @@ Public Class frmCal
         ' A range is applied to every row in the selection, whether or not the channel is switched
         ' on.
         For nRow As Integer = uGrid.nRow To uGrid.nRowSel
-            cChCond = Me.m_cTempChConds(nRow)
+            cChCond = Me.m_cTempChConds.Item(nRow)
             cChCond.nRangeNum = sValue
             CondChange.Invoke(nRow, nCol, cChCond)
         Next nRow

@@ -383,7 +383,7 @@ Public Class frmCheck
         Dim c As MyDraLibrary.clsDraChCond
         ' nStep is 1-based, and the grid row is nStep - 1. The channel number is padded to three
         ' digits, so 7 shows as "007". Test columns are reset to "----" until results arrive.
-        c = m_cTempChConds(nStep - 1)
+        c = m_cTempChConds.Item(nStep - 1)
 
         m_cHeaders.SetInit(nStep, True)
         m_cHeaders.SetValueByKey(eHeaderColIndex.nCh, nStep - 1, c.nChSeries.ToString("000"))
@@ -410,7 +410,7 @@ Public Class frmCheck
         nDataCol = nCheck
         With uMyGrid
             For i As Integer = .nRow To .nRowSel
-                If m_cTempChConds(i).nCheckOnOff = 1 Then
+                If m_cTempChConds.Item(i).nCheckOnOff = 1 Then
                     .SetText(i, nDataCol, "")
                 End If
             Next
@@ -787,7 +787,7 @@ Public Class frmCheck
         Dim c As MyDraLibrary.clsDraChCond
         Dim nCheckOnOff As Integer
         ' nRow must be a valid channel row, since it is read before the column is tested.
-        c = m_cTempChConds(nRow)
+        c = m_cTempChConds.Item(nRow)
 
         Select Case nCol
             Case eDataColIndex.nOnOff  'On/Off
@@ -1066,7 +1066,7 @@ Public Class frmCheck
         ' Applies to the selected rows nRow to nRowSel. If nRowSel is below nRow nothing changes,
         ' and rows whose channel is off are skipped.
         For nRow = s.nRow To s.nRowSel
-            c = m_cTempChConds(nRow)
+            c = m_cTempChConds.Item(nRow)
             If c.nOnOff = 1 Then
                 Select Case s.nCol
                     ' Only the On/Off column changes data. The call below still redraws the cell.
@@ -1487,7 +1487,7 @@ Public Class frmCheck
         Dim sText As String
 
         For i As Integer = 0 To m_cTempChConds.Count() - 1
-            c = m_cTempChConds(i)
+            c = m_cTempChConds.Item(i)
             ' Only rows whose check is on are written. Other rows keep what they already show.
             If c.nCheckOnOff = 1 Then
                 Select Case nCol
