@@ -153,6 +153,20 @@ Public Class MonitorJobsTests
     End Sub
 
     <Fact>
+    Public Sub CheckAndCalibrationDialogsListEveryChannelInItsRow()
+        modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
+        Dim cSet As New clsSetCond()
+        cSet.cDraConds(1).cDraChConds(3).nCheckOnOff = 0
+        cSet.cDraConds(1).cDraChConds(2).nCalOnOff = 0
+        Using fMain As New mdiMain(), fCheck As New frmCheck With {.cDraConds = cSet.cDraConds}, fCal As New frmCal With {.cDraConds = cSet.cDraConds}
+            fCheck.Show(fMain)
+            fCal.Show(fMain)
+            Assert.Equal({"ON", "ON", "OFF"}, {fCheck.uMyGrid.GetText(0, 0), fCheck.uMyGrid.GetText(1, 0), fCheck.uMyGrid.GetText(2, 0)})
+            Assert.Equal({"ON", "OFF", "ON"}, {fCal.uMyGrid.GetText(0, 1), fCal.uMyGrid.GetText(1, 1), fCal.uMyGrid.GetText(2, 1)})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CalibrationPutsTheCalValueOnItsChannelsWhileMonitoring()
         Using r As New RecorderStandIn()
             Dim ctrl = Connect(r.nPort(0))
