@@ -46,7 +46,7 @@ Public Class DRA7162Tests
         End Try
     End Sub
 
-    Private Shared Function NewMainWindow() As mdiMain
+    Friend Shared Function NewMainWindow() As mdiMain
         modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
         Dim cPer As New clsEnvironPersonal()
         cPer.SetInit(Path.GetTempPath())
