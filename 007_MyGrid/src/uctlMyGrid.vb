@@ -33,36 +33,36 @@ Public Class uctlMyGrid
     ''' <summary>
     ''' 表示データ（1列 = 1項目）
     ''' </summary>
-    Protected m_cHeaderItems As MyData.clsItemCollection
-    Protected m_cDataItems As MyData.clsItemCollection
+    Private m_cHeaderItems As MyData.clsItemCollection
+    Private m_cDataItems As MyData.clsItemCollection
 
     ''' <summary>
     ''' データセルの色
     ''' </summary>
-    Protected m_cDataCellStatus As New clsCellStatusCollection
+    Private m_cDataCellStatus As New clsCellStatusCollection
 
     ''' <summary>
     ''' 選択範囲と、その起点（マウスダウンしたセル）
     ''' </summary>
-    Protected m_cSelectedCell As New clsSelectedCell
+    Private m_cSelectedCell As New clsSelectedCell
     Private m_nDownRow As Integer = -1
     Private m_nDownCol As Integer = -1
     Private m_blnDrag As Boolean = False
 
-    Protected m_nNumOfRow As Integer = 2
-    Protected m_nFixedNumOfRow As Integer = 2
+    Private m_nNumOfRow As Integer = 2
+    Private m_nFixedNumOfRow As Integer = 2
     Protected m_nRowHeight As Integer = 20
-    Protected m_blnVScrollBar As Boolean = True
-    Protected m_blnHScrollBar As Boolean = True
-    Protected m_blnEnabled As Boolean = True
+    Private m_blnVScrollBar As Boolean = True
+    Private m_blnHScrollBar As Boolean = True
+    Private m_blnEnabled As Boolean = True
 
     ''' <summary>
     ''' 描画用イメージ。ヘッダーとデータは分割ペインごと（0:上, 1:下）
     ''' </summary>
-    Protected m_imgHeaderFixed As Bitmap = New Bitmap(1, 1)
+    Private m_imgHeaderFixed As Bitmap = New Bitmap(1, 1)
     Protected m_imgDataFixed As Bitmap = New Bitmap(1, 1)
     Protected m_imgHeader() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
-    Protected m_imgData() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
+    Private m_imgData() As Bitmap = {New Bitmap(1, 1), New Bitmap(1, 1)}
 
     Private m_pictHeader() As PictureBox
     Private m_pictData() As MyPictureBox
@@ -82,14 +82,20 @@ Public Class uctlMyGrid
     Private m_nSplitHeight As Integer = 0
     Private m_nActivePane As Integer = 0
 
-    Protected m_tHeaderFixedBackColor As Color = SystemColors.Control
-    Protected m_tHeaderFixedForeColor As Color = SystemColors.WindowText
+    ''' <summary>
+    ''' 列幅変更中の列（-1 = なし）と、データ部に引く位置線の下の絵の退避先
+    ''' </summary>
+    Private m_nResizeCol As Integer = -1
+    Private m_cCutBuf As New clsImageCutBuf
+
+    Private m_tHeaderFixedBackColor As Color = SystemColors.Control
+    Private m_tHeaderFixedForeColor As Color = SystemColors.WindowText
     Protected m_tDataFixedBackColor As Color = SystemColors.Control
     Protected m_tDataFixedForeColor As Color = SystemColors.WindowText
-    Protected m_tHeaderBackColor As Color = SystemColors.Control
-    Protected m_tHeaderForeColor As Color = SystemColors.WindowText
-    Protected m_tDataGridColor As Color = SystemColors.ControlLight
-    Protected m_tDataSelectedColor As Color = Color.FromArgb(128, 49, 106, 197)
+    Private m_tHeaderBackColor As Color = SystemColors.Control
+    Private m_tHeaderForeColor As Color = SystemColors.WindowText
+    Private m_tDataGridColor As Color = SystemColors.ControlLight
+    Private m_tDataSelectedColor As Color = Color.FromArgb(128, 49, 106, 197)
 #End Region
 
     Public Sub New()
@@ -895,6 +901,64 @@ Public Class uctlMyGrid
     ''' <summary>
     ''' フォーカスはキー入力を受けるデータ部へ渡す
     ''' </summary>
+    ''' <summary>
+    ''' 列見出しの右端（前後1ピクセル）をドラッグして列幅を変える。ドラッグ中は上のペインに位置線を引く
+    ''' </summary>
+    Private Sub pictDataFixed_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseDown
+        If e.Button = MouseButtons.Left Then
+            m_nResizeCol = m_cDataColumnConds.SearchColumnRight(e.X)
+            If m_nResizeCol >= 0 Then
+                m_cCutBuf.cSourceImage = m_imgData(0)
+                SetResizeLine(e.X)
+            End If
+        End If
+    End Sub
+
+    Private Sub pictDataFixed_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseMove
+        If m_nResizeCol >= 0 Then
+            SetResizeLine(e.X)
+        ElseIf m_cDataColumnConds.SearchColumnRight(e.X) >= 0 Then
+            pictDataFixed.Cursor = Cursors.VSplit
+        Else
+            pictDataFixed.Cursor = Cursors.Default
+        End If
+        RaiseEvent evtMouseMove(Me, -1, -1, e)
+    End Sub
+
+    Private Sub pictHeader_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictHeaderFixed.MouseMove, pictHeader0.MouseMove, pictHeader1.MouseMove
+        RaiseEvent evtMouseMove(Me, -1, -1, e)
+    End Sub
+
+    Private Sub pictDataFixed_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseUp
+        If m_nResizeCol >= 0 Then
+            m_cCutBuf.Paste()
+            With m_cDataColumnConds.Item(m_nResizeCol)
+                ' nRight - nWidth は列の左隣の位置
+                .nWidth = Math.Max(4, e.X - (.nRight - .nWidth))
+            End With
+            m_nResizeCol = -1
+            SetLayout()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Puts back the picture under the previous line, keeps the strip under the new one and draws
+    ''' the line there.
+    ''' </summary>
+    Private Sub SetResizeLine(ByVal nX As Integer)
+        Dim img As Bitmap = m_cCutBuf.cSourceImage
+        m_cCutBuf.Paste()
+        m_cCutBuf.tRect = New Rectangle(Math.Max(0, Math.Min(nX, img.Width - 1)), 0, 1, img.Height)
+        m_cCutBuf.Cut()
+
+        Dim gr As Graphics = Graphics.FromImage(img)
+        gr.DrawLine(Pens.Black, m_cCutBuf.tRect.X, 0, m_cCutBuf.tRect.X, img.Height)
+        gr.Dispose()
+        gr = pictData0.CreateGraphics()
+        gr.DrawImage(img, 0, 0)
+        gr.Dispose()
+    End Sub
+
     Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
         MyBase.OnGotFocus(e)
         m_pictData(m_nActivePane).Focus()
