@@ -1,12 +1,6 @@
 Imports System.IO
 Imports DRA7162
 
-''' <summary>Runs on its own: the main window's message loops do not share Mono's display with other tests.</summary>
-<CollectionDefinition("MainWindow", DisableParallelization:=True)>
-Public Class MainWindowCollection
-End Class
-
-<Collection("MainWindow")>
 Public Class DRA7162Tests
 
     Private Shared Function TempXml() As String
