@@ -135,6 +135,8 @@ Public Class clsProcessM_SetDraDataFDT
 
             '2017/07/10 for FDT Value Naive
             cFiles = cDir.GetFiles("*" & m_cExtns.sFdt & 1.ToString("00"))
+            ' Name order as NTFS gives it, so the files are read in the order they were written under Mono too.
+            Array.Sort(cFiles, Function(a, b) String.Compare(a.Name, b.Name, StringComparison.OrdinalIgnoreCase))
 
             If cFiles.Length = 0 Then Exit Sub
             ' The total number of files, sent with each progress event.
