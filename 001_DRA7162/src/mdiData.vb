@@ -215,9 +215,9 @@ Public Class mdiData
 	Private Sub OpenChildForm_GraphTY(ByVal c As clsDataInfo)
 
 		m_nChildGraphTY_Count += 1
-		' Keys of extracted graphs carry "/n" suffixes, so only the part before the first "/"
-		' names the window. Example: "D:\d\run1.abc/1/2" gives "run1".
-		Dim sTitle As String = Path.GetFileNameWithoutExtension(c.sKey.Split("/"c)(0))
+		' Keys of extracted graphs carry "/n" suffixes, so the key without them names the window
+		' (a path here may hold "/" too). Example: "D:\d\run1.abc/1/2" gives "run1".
+		Dim sTitle As String = Path.GetFileNameWithoutExtension(System.Text.RegularExpressions.Regex.Replace(c.sKey, "(/\d+)+$", ""))
 		Dim cGraphTYCond As New clsGraphTYCond
 		' Default Y-axis conditions take the name and unit of the series that each axis channel
 		' points to.
@@ -256,7 +256,7 @@ Public Class mdiData
 	''' </summary>
 	Private Sub OpenChildForm_GraphTY(ByVal c As clsDataInfo, ByVal f_Ref As frmGraphTY)
 		m_nChildGraphTY_Count += 1
-		Dim sTitle As String = Path.GetFileNameWithoutExtension(c.sKey.Split("/"c)(0))
+		Dim sTitle As String = Path.GetFileNameWithoutExtension(System.Text.RegularExpressions.Regex.Replace(c.sKey, "(/\d+)+$", ""))
 		Dim cGraphTYCond As New clsGraphTYCond
 		cGraphTYCond.CopyProperties(f_Ref.cGraphTYCond)
 		' 子画面生成
@@ -320,7 +320,7 @@ Public Class mdiData
 		' second.
 		If GetViewBoolean(m_sMark_DataList, c.sKey, True) = False Then
 			m_nChildDataList_Count += 1
-			Dim sTitle As String = Path.GetFileNameWithoutExtension(c.sKey.Split("/"c)(0))
+			Dim sTitle As String = Path.GetFileNameWithoutExtension(System.Text.RegularExpressions.Regex.Replace(c.sKey, "(/\d+)+$", ""))
 			' 子画面生成
 			Dim f As New frmDataList
 			Dim ct As New clsChildTag(m_sMark_DataList, c.sKey, m_nChildDataList_Count)

@@ -109,7 +109,7 @@ Partial Class uctlSetGpibNiCond
         'uctlSetGpibNiCond
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.Controls.Add(Me.lblTimeout)
         Me.Controls.Add(Me.cboTimeout)
         Me.Controls.Add(Me.lblTimeoutTitle)

@@ -207,7 +207,7 @@ Partial Class uctlSetSocketCond
         'uctlSetSocketCond
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.Controls.Add(Me.txtIP4)
         Me.Controls.Add(Me.txtIP3)
         Me.Controls.Add(Me.txtIP2)

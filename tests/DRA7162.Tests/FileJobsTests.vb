@@ -110,6 +110,28 @@ Public Class FileJobsTests
         End Try
     End Sub
 
+    ''' <summary>The LAN fields show whole in both dialogs that hold them, though Mono's font scales the dialogs.</summary>
+    <Fact>
+    Public Sub IfCondAndMeterIPShowEveryLanFieldWhole()
+        Dim cConds As clsDraCondCollection = NewConds(1)
+        Dim cSock As MyIfCtrl.clsSocketCond = CType(cConds(1).cIfCond, MyIfCtrl.clsSocketCond)
+        Dim cCtrls As New clsDraCtrlCollection()
+        cCtrls.Add(1, New clsDra162BCtrl With {.blnConnect = False, .cConstDra = New clsConstDra162B()})
+        Using f As New frmIFCond With {.cEnviron = New clsEnviron(), .cDraConds = cConds, .cDraCtrls = cCtrls},
+              fOwner As New Form(), fMeter As New frmSetMeterIP With {.cSocketCond = cSock}
+            f.Show()
+            fOwner.Show()
+            fMeter.Show(fOwner)
+            For Each u As uctlSetSocketCond In {f.uSocketCond, fMeter.uSetNetIP_Now, fMeter.uSetNetIP_Next}
+                Dim cFields As New List(Of Control) From {u.txtIP1, u.txtIP2, u.txtIP3, u.txtIP4, u.txtPort}
+                If u Is f.uSocketCond Then cFields.AddRange({u.lblDelim, u.nudTimeoutSec})
+                For Each c As Control In cFields
+                    Assert.True(u.ClientRectangle.Contains(c.Bounds), u.Name & "." & c.Name & " " & c.Bounds.ToString())
+                Next
+            Next
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FileConvWritesTheRecordingAsCsv()
         Dim sDir As String = NewDir()
@@ -146,6 +168,23 @@ Public Class FileJobsTests
             Assert.Equal(New Single() {7, 8, 9}, sng2.Take(3))
             Assert.Equal("LOAD", c.cDraConds(1).cDraChConds(1).sName)
         Finally
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    ''' <summary>Graph and list windows are titled with the data file's name, its path holding "/" here.</summary>
+    <Fact>
+    Public Sub DataWindowsAreTitledWithTheDataFileName()
+        Dim sDir As String = NewDir()
+        Dim f As New mdiData With {.sTempPath = Path.Combine(sDir, "sng"), .cExtns = New clsExtns(), .cEnvironPersonal = New clsEnvironPersonal(), .cEnviron = New clsEnviron()}
+        Try
+            Dim c As clsDataInfo = LoadDataInfo(WriteRecording(sDir, New Short() {100}, New Short() {7}))
+            f.Show()
+            GetType(mdiData).GetMethod("OpenChildForm_GraphTY", Flags, Nothing, {GetType(clsDataInfo)}, Nothing).Invoke(f, {c})
+            CallPrivate(f, "OpenChildForm_DataLIst", c)
+            Assert.Equal({"グラフ(1) - rec", "データ一覧(1) - rec"}, f.MdiChildren.Select(Function(o) o.Text))
+        Finally
+            f.Dispose()
             Directory.Delete(sDir, True)
         End Try
     End Sub
