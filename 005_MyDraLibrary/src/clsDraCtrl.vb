@@ -1061,7 +1061,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString())
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString())
         Next
 
         '----------------------アンド----------------------
@@ -1078,7 +1078,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "U")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "U")
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "U")
         Next
 
         '----------------------オア----------------------
@@ -1095,7 +1095,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "L")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "L")
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "L")
         Next
     End Sub
 
@@ -1126,7 +1126,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString())
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString())
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString())
             Next
 
             '----------------------アンド----------------------
@@ -1143,7 +1143,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "U")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "U")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "U")
             Next
 
             '----------------------オア----------------------
@@ -1160,7 +1160,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "L")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "L")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "L")
             Next
         End If
 
@@ -1261,7 +1261,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "UPP " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "UPP " & ii.ToString())
+            SetChAndAny(nARY, ii, "UPP " & (ii - 1).ToString())
         Next
     End Sub
 
@@ -1300,7 +1300,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "LOW " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "LOW " & ii.ToString())
+            SetChAndAny(nARY, ii, "LOW " & (ii - 1).ToString())
         Next
     End Sub
 

@@ -121,6 +121,22 @@ Public Class MyDraLibraryTests
     End Sub
 
     <Fact>
+    Public Sub NegativeTriggerContinuousAndAlarmLevelsGoOutAsTheyAre()
+        m_dicAnswer("MDT") = Function(ch) "0"
+        Dim cond As New clsDraCond("DRA-162B", 1, 16)
+        cond.cCommonCond.nOnOffMemoryPartitionTrigger = 1
+        cond.cCommonCond.nContinuousTriggerLevelPercent = 100
+        For ch = 1 To 3
+            cond.cDraChConds(ch).nDTrgOnOff = 1 : cond.cDraChConds(ch).nDTrgTypeNum = ch - 1 : cond.cDraChConds(ch).sngDTrgLevel = -1000
+        Next
+        cond.cDraChConds(1).nUpperOnOff = 1 : cond.cDraChConds(1).sngUpperLevel = -1000
+        cond.cDraChConds(1).nLowerOnOff = 1 : cond.cDraChConds(1).sngLowerLevel = -1000
+        cond.cDraChConds.SetOnOffArrayAll()
+        Dim sent = Run(Sub(c) c.SetBalance(cond, False))
+        AssertInOrder(sent, "TGL -1000", "TGL -1000U", "TGL -1000L", "EXL -1000", "EXL -1000U", "EXL -1000L", "UPP -1000", "LOW -1000")
+    End Sub
+
+    <Fact>
     Public Sub SetCheckSendsChkAndStoresEachChannelsAnswer()
         m_dicAnswer("CHK 0") = Function(ch) "OK"
         m_dicAnswer("CHK 2") = Function(ch) (ch * 10).ToString()
