@@ -565,16 +565,16 @@ Public Class clsDraCtrl
                 For ii As Integer = m_nFCh_Def To m_nLCh_Def
                     If cChConds.nBalOnOffArray(ii - 1) = 1 Then
                         If nERR11(ii - 1) = 1 Then                      'ERR11
-                            ' B = -MDT*A cancels the remaining offset. Example: MDT 120 and A 0.5
-                            ' give B = -60.
-                            cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
+                            ' B = -MDT*AForBv cancels the remaining offset. Example: MDT 120 and
+                            ' AForBv 2 (A 0.5 at 0.5Vrms) give B = -240.
+                            cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffAForBv * -1
                         ElseIf nERR12(ii - 1) = 1 Then                  'ERR12(BAL1の場合以外有り得ない)
                             ' 32767 is the reply taken as a forced judgement, and it leaves B at
                             ' 0.
                             If nMDT(ii - 1) = 32767 Then               'バランスできない場合→1698側の強制判定
                                 cChConds(ii).sngCoeffB = 0
                             ElseIf blnStarinOption = True Then          'バランス2ボタンでスタ（検定用）の場合
-                                cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
+                                cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffAForBv * -1
                             Else                                       'バランス2ボタンでスタ以外の場合
                                 cChConds(ii).sngCoeffB = 0
                             End If

@@ -102,22 +102,25 @@ Public Class MyDraLibraryTests
     End Sub
 
     <Fact>
-    Public Sub SetBalanceTakesOffsetFromMdtOnErr11AndResendsLevels()
-        m_dicAnswer("BAL") = Function(ch) If(ch = 1, "ERR-011", If(ch = 2, "ERR-012", "END"))
+    Public Sub SetBalanceTakesOffsetFromMdtOnErr11AndStrainErr12AndResendsLevels()
+        m_dicAnswer("BAL") = Function(ch) If(ch = 1, "ERR-011", If(ch Mod 2 = 0, "ERR-012", "END"))
         m_dicAnswer("MDT") = Function(ch) If(ch = 2, "32767", (ch * 120).ToString())
         Dim cond As New clsDraCond("DRA-162B", 1, 16)
-        For ch = 4 To 16
+        For ch = 5 To 16
             cond.cDraChConds(ch).nBalOnOff = 0
         Next
         cond.cDraChConds.SetOnOffArrayAll()
-        cond.cDraChConds(1).sngCoeffA = 0.5
+        ' AForBv 2 (A 0.5 at 0.5Vrms): values are shown as raw × 2 + B.
+        cond.cDraChConds(1).sngCoeffA = 0.5 : cond.cDraChConds(1).sngCoeffAForBv = 2
+        cond.cDraChConds(4).sngCoeffA = 0.5 : cond.cDraChConds(4).sngCoeffAForBv = 2
         cond.cDraChConds(2).sngCoeffB = 7
         cond.cDraChConds(3).sngCoeffB = 7
-        Dim sent = Run(Sub(c) c.SetBalance(cond, False))
-        AssertInOrder(sent, "RES", "SET 1;3", "BAL", "MDT", "TGL 0", "UPP 32767", "LOW -32768", "SET 1;16")
-        Assert.Equal(-60.0F, cond.cDraChConds(1).sngCoeffB)
+        Dim sent = Run(Sub(c) c.SetBalance(cond, True))
+        AssertInOrder(sent, "RES", "SET 1;4", "BAL", "MDT", "TGL 0", "UPP 32767", "LOW -32768", "SET 1;16")
+        Assert.Equal(-240.0F, cond.cDraChConds(1).sngCoeffB)
         Assert.Equal(0.0F, cond.cDraChConds(2).sngCoeffB)
         Assert.Equal(0.0F, cond.cDraChConds(3).sngCoeffB)
+        Assert.Equal(-960.0F, cond.cDraChConds(4).sngCoeffB)
     End Sub
 
     <Fact>
