@@ -565,16 +565,16 @@ Public Class clsDraCtrl
                 For ii As Integer = m_nFCh_Def To m_nLCh_Def
                     If cChConds.nBalOnOffArray(ii - 1) = 1 Then
                         If nERR11(ii - 1) = 1 Then                      'ERR11
-                            ' B = -MDT*A cancels the remaining offset. Example: MDT 120 and A 0.5
-                            ' give B = -60.
-                            cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
+                            ' B = -MDT*AForBv cancels the remaining offset. Example: MDT 120 and
+                            ' AForBv 2 (A 0.5 at 0.5Vrms) give B = -240.
+                            cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffAForBv * -1
                         ElseIf nERR12(ii - 1) = 1 Then                  'ERR12(BAL1の場合以外有り得ない)
                             ' 32767 is the reply taken as a forced judgement, and it leaves B at
                             ' 0.
                             If nMDT(ii - 1) = 32767 Then               'バランスできない場合→1698側の強制判定
                                 cChConds(ii).sngCoeffB = 0
                             ElseIf blnStarinOption = True Then          'バランス2ボタンでスタ（検定用）の場合
-                                cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffA * -1
+                                cChConds(ii).sngCoeffB = nMDT(ii - 1) * cChConds(ii).sngCoeffAForBv * -1
                             Else                                       'バランス2ボタンでスタ以外の場合
                                 cChConds(ii).sngCoeffB = 0
                             End If
@@ -1061,7 +1061,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString())
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString())
         Next
 
         '----------------------アンド----------------------
@@ -1078,7 +1078,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "U")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "U")
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "U")
         Next
 
         '----------------------オア----------------------
@@ -1095,7 +1095,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "L")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "L")
+            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "L")
         Next
     End Sub
 
@@ -1126,7 +1126,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString())
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString())
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString())
             Next
 
             '----------------------アンド----------------------
@@ -1143,7 +1143,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "U")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "U")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "U")
             Next
 
             '----------------------オア----------------------
@@ -1160,7 +1160,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "L")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "L")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "L")
             Next
         End If
 
@@ -1261,7 +1261,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "UPP " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "UPP " & ii.ToString())
+            SetChAndAny(nARY, ii, "UPP " & (ii - 1).ToString())
         Next
     End Sub
 
@@ -1300,7 +1300,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "LOW " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "LOW " & ii.ToString())
+            SetChAndAny(nARY, ii, "LOW " & (ii - 1).ToString())
         Next
     End Sub
 
