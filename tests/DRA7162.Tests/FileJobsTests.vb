@@ -193,6 +193,27 @@ Public Class FileJobsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PrintLaysThePageOutOnTheWholeLandscapePaper()
+        Dim sDir As String = NewDir()
+        Try
+            Dim p As New clsProcess_Print With {.cDataInfo = LoadDataInfo(WriteRecording(sDir, New Short() {100, -200, 300}, New Short() {7, 8, 9})), .cGraphTYCond = New clsGraphTYCond()}
+            Dim rect As Rectangle, dpi As SizeF
+            ' The last status (EndPrint) comes while the page graphics still lives.
+            AddHandler p.evtSetStringStatusLabel, Sub(o, s)
+                                                      Dim c As Object = GetType(clsProcess_Print).GetField("m_cPrTestData", Flags).GetValue(p)
+                                                      Dim g As Graphics = CType(GetType(clsPrintAssistOrigin).GetField("m_prGraphics", Flags).GetValue(c), Graphics)
+                                                      If g IsNot Nothing Then rect = CType(GetType(clsPrintAssistOrigin).GetField("m_rectVisibleClip", Flags).GetValue(c), Rectangle) : dpi = New SizeF(g.DpiX, g.DpiY)
+                                                  End Sub
+            p.PrintTestData(0)
+            Dim paper As PaperSize = New PrinterSettings().DefaultPageSettings.PaperSize
+            ' The printable area (no hard margins) is the whole landscape paper, in whole mm.
+            Assert.Equal({CInt(paper.Height * 0.254), CInt(paper.Width * 0.254)}, {CInt(rect.Width / dpi.Width * 25.4), CInt(rect.Height / dpi.Height * 25.4)})
+        Finally
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
     Private Shared Function NewMainWindow(sDir As String) As mdiMain
         Dim cPer As New clsEnvironPersonal With {.sXmlFileName = Path.Combine(sDir, "EnvironPersonal.xml")}
         cPer.SetInit(sDir)
