@@ -112,12 +112,18 @@ Public Class clsProcess_Print
 
         '用紙の向きを横に設定（縦にする場合はFalseに設定）
         m_pd.DefaultPageSettings.Landscape = True
-        ' Mono turns neither the preview's page images nor, through CUPS, the printed pages after the
-        ' first for Landscape: there the paper itself is turned.
-        If Type.GetType("Mono.Runtime") IsNot Nothing Then m_pd.DefaultPageSettings.PaperSize = New PaperSize(m_pd.DefaultPageSettings.PaperSize.PaperName, m_pd.DefaultPageSettings.PaperSize.Height, m_pd.DefaultPageSettings.PaperSize.Width) : m_pd.DefaultPageSettings.Landscape = False
-        ' Mono's PostScript print graphics turns pixels into points by the printer's dpi, but not text
-        ' positions nor pen widths; at 72 dpi a pixel is a point, so all of the page agrees.
-        If Type.GetType("Mono.Runtime") IsNot Nothing Then m_pd.DefaultPageSettings.PrinterResolution = New PrinterResolution With {.Kind = PrinterResolutionKind.Custom, .X = 72, .Y = 72}
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            With m_pd.DefaultPageSettings
+                ' Mono turns neither the preview's page images nor, through CUPS, the printed pages
+                ' after the first for Landscape: there the paper itself is turned.
+                .PaperSize = New PaperSize(.PaperSize.PaperName, .PaperSize.Height, .PaperSize.Width)
+                .Landscape = False
+                ' Mono's PostScript print graphics turns pixels into points by the printer's dpi, but
+                ' not text positions nor pen widths; at 72 dpi a pixel is a point, so all of the page
+                ' agrees.
+                .PrinterResolution = New PrinterResolution With {.Kind = PrinterResolutionKind.Custom, .X = 72, .Y = 72}
+            End With
+        End If
         'BeginPrintイベントハンドラでイベントハンドラを追加
         AddHandler m_pd.BeginPrint, AddressOf Pd_BeginPrintTestData
 
