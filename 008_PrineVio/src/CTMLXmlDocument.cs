@@ -453,6 +453,7 @@ namespace PrineVio
                     if (attCol.Item(j).Name == "id")
                     {
                         attCol.Item(j).Value = in_AttributesValue;
+                        retBool = true;
                         break;
                     }
                 }
@@ -547,12 +548,12 @@ namespace PrineVio
         /// <param name="inElementName"></param>
         public void RemoveElement(string inParentName, string inElementName)
         {
-            foreach (XmlNode inXmlElm in m_XmlDocument.GetElementsByTagName(inElementName))
+            foreach (XmlNode inXmlElm in m_XmlDocument.GetElementsByTagName(inElementName).Cast<XmlNode>().ToList())
             {
                 if (inXmlElm.ParentNode.NodeType == XmlNodeType.Element &&
                     inXmlElm.ParentNode.Name == inParentName)
                 {
-                    inXmlElm.RemoveAll();
+                    inXmlElm.ParentNode.RemoveChild(inXmlElm);
                 }
             }
         }
