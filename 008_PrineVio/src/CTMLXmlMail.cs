@@ -21,7 +21,7 @@ namespace PrineVio
         /// <summary>
         /// 項目タグ名称
         /// </summary>
-        static private string[] TagNameNumbers = { "RENRENIAMailPOP",
+        static private string[] TagNames = { "RENRENIAMailPOP",
                                 "RENRENIAMailSendAddress",
                                 "three",
         };
@@ -91,12 +91,12 @@ namespace PrineVio
             // 暗号化を行う
             inPassword = EncodePrineVioMai(true, inPassword);
             // Eleemnt "RENRENIAMailPOP"  "ネット登録情報チェック"
-            XmlElement nodeElem = GetElementbyAttributeID(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue);
+            XmlElement nodeElem = GetElementbyAttributeID(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue);
             // 指定したエレメントが nullでなければ情報を更新
             if (nodeElem == null)
             {
                 // 新規に作る
-                nodeElem = m_XmlDocument.CreateElement(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], m_xmlns);
+                nodeElem = m_XmlDocument.CreateElement(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], m_xmlns);
                 RootDocumentElement.AppendChild(nodeElem);
 
                 // id属性を追加
@@ -110,13 +110,13 @@ namespace PrineVio
             else
             {
                 // ホスト名を更新
-                SetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "hostname", inHostname);
+                SetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "hostname", inHostname);
 
                 // ユーザー名を更新
-                SetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "username", inUsername);
+                SetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "username", inUsername);
 
                 // パスワードを更新
-                SetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "password", inPassword);
+                SetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], in_AttributesValue, "password", inPassword);
             }
             return true;
         }
@@ -130,10 +130,10 @@ namespace PrineVio
         {
             List<string> retText = new List<string>();
 
-            retText.Add(GetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "hostname"));    // ホスト名
-            retText.Add(GetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "username"));    // ユーザー名
+            retText.Add(GetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "hostname"));    // ホスト名
+            retText.Add(GetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "username"));    // ユーザー名
             retText.Add(EncodePrineVioMai(false,
-            GetAttributeElementInnerText(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "password")));              // パスワード
+            GetAttributeElementInnerText(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailPOP], inAttributesValue, "password")));              // パスワード
 
             return retText;
         }
@@ -183,13 +183,13 @@ namespace PrineVio
         protected bool SetRENRENIAMailAddress(string inAttributesValue, List<string> inAddress)
         {
             // Eleemnt "RENRENIAMailSendAddress"  "アドレスチェック」
-            XmlElement nodeElem = GetElementbyAttributeID(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], inAttributesValue);
+            XmlElement nodeElem = GetElementbyAttributeID(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], inAttributesValue);
 
             // 指定したエレメントが nullでなければ情報を更新
             if (nodeElem == null)
             {
                 // 新規に作る
-                nodeElem = m_XmlDocument.CreateElement(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], m_xmlns);
+                nodeElem = m_XmlDocument.CreateElement(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], m_xmlns);
                 RootDocumentElement.AppendChild(nodeElem);
             }
             else
@@ -228,7 +228,7 @@ namespace PrineVio
         /// <returns></returns>
         public List<string> GetRENRENIAMailAddress(string in_AttributesValue)
         {
-            List<string> retText = GetAttributeElementInnerTextList(TagNameNumbers[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], in_AttributesValue, "Address");
+            List<string> retText = GetAttributeElementInnerTextList(TagNames[(int)RENRENIAMailMobileTagName.kRENRENIAMailSendAddress], in_AttributesValue, "Address");
             return retText;
         }
 

@@ -4,7 +4,7 @@ Imports System.Reflection
 Imports DRA7162
 Imports MyDraLibrary
 
-''' <summary>File, view, print and window jobs of the program (issue 10).</summary>
+''' <summary>File, view, print and window jobs of the program.</summary>
 Public Class FileJobsTests
 
     Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
