@@ -26,10 +26,10 @@ Public Class clsGpibContecCond
     ''' </summary>
     Public Sub SetInit()
         m_sInstrumentName = String.Empty
-        m_nAddress = 1
+        m_nAddress = clsGpibConst.eAddress.Lower
         ' 10 s lies inside clsIfConst.eTimeoutLimit (1 to 30).
         m_nTimeoutSec = 10
-        m_nDelim = 0
+        m_nDelim = clsIfConst.eDelim.nCrLf
     End Sub
     ''' <summary>
     '''GPIBアドレス(1～31)

@@ -33,13 +33,12 @@ Public Class clsGpibNiCond
     ''' </summary>
     Public Sub SetInit()
         m_sInstrumentName = String.Empty
-        ' Address 1 is clsGpibConst.eAddress.Lower; timeout 13 is 10s.
-        m_nAddress = 1
-        m_nTimeOut = 13
+        m_nAddress = clsGpibConst.eAddress.Lower
+        m_nTimeOut = NationalInstruments.NI4882.TimeoutValue.T10s
         m_blnTerminateReadOnEndOfString = False
         m_bytEndOfStringCharacter = 10
         m_blnServiceRequest = False
-        m_nDelim = 0
+        m_nDelim = clsIfConst.eDelim.nCrLf
     End Sub
     ''' <summary>
     '''GPIBアドレス(1～31)

@@ -15,7 +15,7 @@ Public Class clsIfCond
     ''' <summary>
     ''' 0 is eDelim.nCrLf, 1 is eDelim.nCr.
     ''' </summary>
-    Protected m_nDelim As Integer = 0
+    Protected m_nDelim As Integer = clsIfConst.eDelim.nCrLf
 
     ''' <summary>
     '''コンストラクタ．

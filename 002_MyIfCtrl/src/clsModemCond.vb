@@ -40,7 +40,7 @@ Public Class clsModemCond
         m_nNumOfDial = 3
         m_blnEscOnOff = False
         m_nEscOnOffWaitTimeSec = 3
-        m_nDelim = 0
+        m_nDelim = clsIfConst.eDelim.nCrLf
     End Sub
     ''' <summary>
     '''RS-232C通信条件

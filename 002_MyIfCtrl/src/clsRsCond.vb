@@ -40,7 +40,7 @@ Public Class clsRsCond
         m_nLength = clsRsConst.eLength.n8
         m_nFlowCtrl = clsRsConst.eFlowCtrl.nNone
         m_nTimeOutSs = 10
-        m_nDelim = 0
+        m_nDelim = clsIfConst.eDelim.nCrLf
     End Sub
     ''' <summary>
     '''ポート名(例, "COM1")

@@ -27,8 +27,8 @@ Public Class MyDraLibraryTests
                     sel.Clear()
                     f = Function(ch) "END"
                 ElseIf s.StartsWith("SET ") Then
-                    Dim n = s.Substring(4).Split(";"c)
-                    chs = Enumerable.Range(CInt(n(0)), CInt(n(1)) - CInt(n(0)) + 1).ToList()
+                    Dim sChs = s.Substring(4).Split(";"c)
+                    chs = Enumerable.Range(CInt(sChs(0)), CInt(sChs(1)) - CInt(sChs(0)) + 1).ToList()
                     f = Function(ch) If(ch <= m_nPresent, "END", "ERRCH")
                     sel.UnionWith(chs.Where(Function(ch) ch <= m_nPresent))
                 ElseIf Not m_dicAnswer.TryGetValue(s, f) Then
@@ -265,7 +265,7 @@ Public Class MyDraLibraryTests
 
     ''' <summary>Two channels of sixteen on: ch 1 "LOAD" 0.5 kN/count at 0.5Vrms, ch 2 with a data trigger and an upper alarm.</summary>
     Private Shared Function NewConds() As clsDraCondCollection
-        Dim conds As New clsDraCondCollection("DRA-162B", 1, 16, 5)
+        Dim conds As New clsDraCondCollection("DRA-162B", 1, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)
         With conds(1)
             For ch = 3 To 16
                 .cDraChConds(ch).nOnOff = 0
@@ -346,8 +346,8 @@ Public Class MyDraLibraryTests
 
     <Fact>
     Public Sub CondCollectionCopiesAndComparesUnitsChannelsAndLink()
-        Dim a As New clsDraCondCollection("DRA-162B", 2, 16, 5)
-        Dim b As New clsDraCondCollection("DRA-162B", 2, 16, 5)
+        Dim a As New clsDraCondCollection("DRA-162B", 2, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)
+        Dim b As New clsDraCondCollection("DRA-162B", 2, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)
         Assert.True(a.EqualProperties(b))
         b(2).cDraChConds(3).sngCoeffA = 2
         CType(b(1).cIfCond, MyIfCtrl.clsSocketCond).nPortNumber = 5000
@@ -358,7 +358,7 @@ Public Class MyDraLibraryTests
         CType(a(1).cIfCond, MyIfCtrl.clsSocketCond).nPortNumber = 5001
         Assert.False(a.EqualProperties(b))
         Assert.True(a.EqualProperties_WithoutIfCond(b))
-        Assert.False(a.EqualProperties(New clsDraCondCollection("DRA-162B", 1, 16, 5)))
+        Assert.False(a.EqualProperties(New clsDraCondCollection("DRA-162B", 1, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)))
     End Sub
 
 End Class
