@@ -899,9 +899,6 @@ Public Class uctlMyGrid
     End Sub
 
     ''' <summary>
-    ''' フォーカスはキー入力を受けるデータ部へ渡す
-    ''' </summary>
-    ''' <summary>
     ''' 列見出しの右端（前後1ピクセル）をドラッグして列幅を変える。ドラッグ中は上のペインに位置線を引く
     ''' </summary>
     Private Sub pictDataFixed_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pictDataFixed.MouseDown
@@ -959,6 +956,9 @@ Public Class uctlMyGrid
         gr.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' フォーカスはキー入力を受けるデータ部へ渡す
+    ''' </summary>
     Protected Overrides Sub OnGotFocus(ByVal e As EventArgs)
         MyBase.OnGotFocus(e)
         m_pictData(m_nActivePane).Focus()

@@ -324,7 +324,7 @@ Public Class clsDraUnit
     End Sub
 
     ''' <summary>
-    ''' FDT scans nFrom.. that are due by now (at most nMax): &amp;H8000, data number, one word per channel.
+    ''' FDT scans nNext.. that are due by now (at most nMax): &amp;H8000, data number, one word per channel.
     ''' </summary>
     Public Function GetScans(ByVal lstCh As List(Of Integer), ByVal dblT0 As Double, ByRef nNext As Long, ByVal nMax As Integer) As Byte()
         Dim lst As New List(Of Byte)

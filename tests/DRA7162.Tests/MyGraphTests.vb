@@ -94,8 +94,8 @@ Public Class MyGraphTests
         u.SetLineDataAll()
         Dim c As clsScale = u(0).cYAxis.cScale
         Assert.True(c.sngMin <= -3 AndAlso c.sngMax >= 42, c.sngMin & " to " & c.sngMax)
-        Dim nDiv As Single = (c.sngMax - c.sngMin) / c.sngStep
-        Assert.Equal(CSng(Math.Round(nDiv)), nDiv)
+        Dim sngDiv As Single = (c.sngMax - c.sngMin) / c.sngStep
+        Assert.Equal(CSng(Math.Round(sngDiv)), sngDiv)
         Assert.Equal(c.sngMax, u(0).cYAxis.cScaleFixed.sngMax)
         Assert.True(IsAt(Shot(u), u, 5, 42, Color.Red))
     End Sub
