@@ -109,7 +109,7 @@ Public Class clsGraphTYCondCollection
     Public Sub CopyProperties(ByRef cs As clsGraphTYCondCollection)
         Dim c As clsGraphTYCond
         For Each c In Me.GetValueList
-            c.CopyProperties(cs.ItemByKey(c.nKey))
+            If cs.ItemByKey(c.nKey) IsNot Nothing Then c.CopyProperties(cs.ItemByKey(c.nKey))
         Next
     End Sub
 
@@ -124,7 +124,7 @@ Public Class clsGraphTYCondCollection
             EqualProperties = False
         Else
             For Each c In Me.GetValueList
-                If Not c.EqualProperties(cs.ItemByKey(c.nKey)) Then
+                If cs.ItemByKey(c.nKey) Is Nothing OrElse Not c.EqualProperties(cs.ItemByKey(c.nKey)) Then
                     EqualProperties = False
                     Exit For
                 End If
