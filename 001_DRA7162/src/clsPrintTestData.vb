@@ -73,6 +73,7 @@ Public Class clsPrintTestData
         Else
             e.HasMorePages = True
         End If
+        m_cPrintTestDataSub.Dispose()
         m_cPrintTestDataSub = Nothing
     End Sub
 

@@ -79,7 +79,7 @@ Public Class clsPrintTestDataSub
     'デストラクタ
     '----------------------------------------------------------------------------------------------------
     Public Sub Dispose() Implements System.IDisposable.Dispose 'Ver.02
-        ' A second call does nothing. Only the references to the graph parts are dropped here.
+        ' A second call does nothing. The graph part fonts are disposed and the references to the graph parts are dropped here.
         If Not m_blnDisposed Then
             SetNothing_GraphSet()
             m_blnDisposed = True
@@ -445,6 +445,9 @@ Public Class clsPrintTestDataSub
         cGridTickY = Nothing
         cGridGridY = Nothing
 
+        If cFontLabel IsNot Nothing Then cFontLabel.Dispose()
+        If cFontMemori IsNot Nothing Then cFontMemori.Dispose()
+        If cFontTitle IsNot Nothing Then cFontTitle.Dispose()
         cFontLabel = Nothing
         cFontMemori = Nothing
         cFontTitle = Nothing
