@@ -110,10 +110,10 @@ Public Class clsPrinterCond
         mSoftMargin.Bottom = pd.DefaultPageSettings.Margins.Bottom
 
         If ri.IsMetric Then
-            mSoftMargin.Top = CInt(mSoftMargin.Top / 10.0F / 25.4F * Gr.DpiY)
-            mSoftMargin.Left = CInt(mSoftMargin.Left / 10.0F / 25.4F * Gr.DpiX)
-            mSoftMargin.Right = CInt(mSoftMargin.Right / 10.0F / 25.4F * Gr.DpiX)
-            mSoftMargin.Bottom = CInt(mSoftMargin.Bottom / 10.0F / 25.4F * Gr.DpiY)
+            mSoftMargin.Top = CInt(mSoftMargin.Top / 100.0F * Gr.DpiY)
+            mSoftMargin.Left = CInt(mSoftMargin.Left / 100.0F * Gr.DpiX)
+            mSoftMargin.Right = CInt(mSoftMargin.Right / 100.0F * Gr.DpiX)
+            mSoftMargin.Bottom = CInt(mSoftMargin.Bottom / 100.0F * Gr.DpiY)
         Else
             ' Hundredths of an inch become device pixels. A margin of 100 at 600 dpi gives 600 px.
             mSoftMargin.Top = CInt(mSoftMargin.Top / 100.0F * Gr.DpiY)
@@ -236,10 +236,10 @@ Public Class clsPrinterCond
         mSoftMargin.Bottom = pd.DefaultPageSettings.Margins.Bottom
 
         If ri.IsMetric Then
-            mSoftMargin.Top = CInt(mSoftMargin.Top / 10.0F / 25.4F * Gr.DpiY)
-            mSoftMargin.Left = CInt(mSoftMargin.Left / 10.0F / 25.4F * Gr.DpiX)
-            mSoftMargin.Right = CInt(mSoftMargin.Right / 10.0F / 25.4F * Gr.DpiX)
-            mSoftMargin.Bottom = CInt(mSoftMargin.Bottom / 10.0F / 25.4F * Gr.DpiY)
+            mSoftMargin.Top = CInt(mSoftMargin.Top / 100.0F * Gr.DpiY)
+            mSoftMargin.Left = CInt(mSoftMargin.Left / 100.0F * Gr.DpiX)
+            mSoftMargin.Right = CInt(mSoftMargin.Right / 100.0F * Gr.DpiX)
+            mSoftMargin.Bottom = CInt(mSoftMargin.Bottom / 100.0F * Gr.DpiY)
         Else
             mSoftMargin.Top = CInt(mSoftMargin.Top / 100.0F * Gr.DpiY)
             mSoftMargin.Left = CInt(mSoftMargin.Left / 100.0F * Gr.DpiX)
