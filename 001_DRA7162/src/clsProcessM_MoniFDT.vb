@@ -32,6 +32,7 @@ Public Class clsProcessM_MoniFDT
 
     Friend Sub Start()
         Try
+            m_blnCanceled = False
             m_BGW = New BackgroundWorker
             m_BGW.RunWorkerAsync()
         Catch ex As Exception
