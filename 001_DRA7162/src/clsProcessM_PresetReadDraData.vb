@@ -44,6 +44,7 @@ Public Class clsProcessM_PresetReadDraData
     Private Sub BGW_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles m_BGW.DoWork
         ' Dispatches on the first three characters of the trigger command. Any other prefix does
         ' no work.
+        Try
         Select Case m_sCommand.Substring(0, 3)     'TRGˆ—
 
             Case "TRG", "DTG"
@@ -60,8 +61,12 @@ Public Class clsProcessM_PresetReadDraData
                 MemoryDiviedTrigger(e)
 
             Case Else   'ˆ—‚Èƒyƒ
+                e.Result = "CANCEL"
 
         End Select
+        Catch ex As Exception
+            e.Result = ex.Message
+        End Try
     End Sub
 
     Private Sub NormalTrigger(ByVal e As System.ComponentModel.DoWorkEventArgs)
