@@ -22,6 +22,7 @@ Public Class clsProcessM_SetDra
     ''' <remarks></remarks>
     Friend Overloads Sub Start(blnCheckHardOnOff As Boolean)
         m_blnCheckHardOnOff = blnCheckHardOnOff
+        m_nMaxMemory = -1
 
         Try
             m_blnCanceled = False
