@@ -234,7 +234,7 @@ Public Class clsProcessM_SetDraDataFDT
             Next
 
         Catch ex As Exception
-
+            Throw
         Finally
             RemoveHandler cData.evtSetCount, AddressOf SetDraDataFDT_SetCount
             RemoveHandler cData.evtWriteEnd_WithCount, AddressOf SetDraDataFDT_WriteEnd
@@ -376,10 +376,10 @@ Public Class clsProcessM_SetDraDataFDT_OnMeasFDT
                 Select Case Me.nFlagSetDraDataFDT
                     Case eFlagSetDraDataFDT.nNone
                     Case eFlagSetDraDataFDT.nWait
-                        Me.SetDraDataFDT()
-                        ' Events that arrive during a pass find the flag at nWait and are dropped.
-                        ' The pass itself rescans the folder, so later files are still handled.
+                        ' The flag is cleared before the pass, so events that arrive during a pass
+                        ' request another pass and later files are still handled.
                         Me.nFlagSetDraDataFDT = eFlagSetDraDataFDT.nNone
+                        Me.SetDraDataFDT()
                     Case Else
                 End Select
                 Threading.Thread.Sleep(10)
@@ -548,7 +548,7 @@ Public Class clsProcessM_SetDraDataFDT_OnMeasFDT
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
