@@ -146,6 +146,7 @@ Public Class clsProcess_Print
                     '印刷
                     m_pd.Print()
                 End If
+                pdlg.Dispose()
             Case 2 '' 2=m_nPrintPreView
                 ' The preview takes the main window's place with the same icon, title, bounds and
                 ' state; Closed_PPreviewDlg shows the main window again.
@@ -164,6 +165,7 @@ Public Class clsProcess_Print
                 ppvwdlg.Document = m_pd  'プレビューするドキュメントを指定
                 AddHandler ppvwdlg.FormClosed, AddressOf Closed_PPreviewDlg
                 ppvwdlg.ShowDialog()
+                ppvwdlg.Dispose()
                 ppvwdlg = Nothing
         End Select
 
