@@ -911,6 +911,7 @@ Public Class frmBalance
         With CType(sender, clsProcessM_SetBalAndMoni)
 
             RemoveHandler .evtEnd, AddressOf Me.End_Moni
+            RemoveHandler .evtBalEnd, AddressOf Me.SetBalData
             RemoveHandler .evtSetMoniValue, AddressOf SetMoniValue
 
             m_sProcessMsg(.nProcessIndex - 1) = .sProcessMsg
@@ -974,9 +975,7 @@ Public Class frmBalance
     ''' </summary>
     Private Sub SetBalData(ByVal sender As Object)
 
-        m_nProcessCount_Bal -= 1
-
-        If m_nProcessCount_Bal = 0 Then
+        If Threading.Interlocked.Decrement(m_nProcessCount_Bal) = 0 Then
             If InvokeRequired Then
                 Invoke(New m_SetForm_Delegate(AddressOf End_Bal_SetForm))
             Else
@@ -1000,17 +999,17 @@ Public Class frmBalance
 
             .nFlagMoni = 1
 
-            ' Each delivery gets its own info object. Overwriting the field does not change what
-            ' an already started thread received.
-            m_cInfo_MoniValueInBalDlg = New clsInfo_MoniValueInBalDlg
-            m_cInfo_MoniValueInBalDlg.nIndex = .nProcessIndex
-            m_cInfo_MoniValueInBalDlg.shortMDT = shortMDT
-            m_cInfo_MoniValueInBalDlg.shortARM = shortARM
+            ' Each delivery gets its own info object, held in a local variable, so concurrent
+            ' deliveries do not share it.
+            Dim cInfo As New clsInfo_MoniValueInBalDlg
+            cInfo.nIndex = .nProcessIndex
+            cInfo.shortMDT = shortMDT
+            cInfo.shortARM = shortARM
 
             ' Invoke waits for the UI thread. Running it on a separate thread means that wait does
             ' not happen on the process's own thread.
             With New Threading.Thread(New Threading.ParameterizedThreadStart(AddressOf SetMoniValueInBalDlg))
-                .Start(m_cInfo_MoniValueInBalDlg)
+                .Start(cInfo)
             End With
 
         End With
