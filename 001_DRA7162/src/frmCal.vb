@@ -460,6 +460,8 @@ Public Class frmCal
                         cDraChCond.nCalOnOff = nNum
                         SetGridForeColor_ByOnOff(Me.uMyGrid, nRow, nCol, cDraChCond.nCalOnOff)
                     End If
+                Else
+                    bChange = False
                 End If
             ' If the input is not a valid real number, the stored value is kept. The cell is
             ' always rewritten from the stored value.
@@ -934,7 +936,7 @@ Public Class frmCal
         MenuItems.Add(New MenuItem(m_cLocRM.GetString("CMenuEditCopy", Global_CI), New EventHandler(AddressOf Me.CMenuEditCopy)))
         MenuItems.Add(New MenuItem(m_cLocRM.GetString("CMenuEditPaste", Global_CI), New EventHandler(AddressOf Me.CMenuEditPaste)))
         ' Paste is enabled only when the clipboard holds text.
-        If System.Windows.Forms.Clipboard.GetDataObject().GetDataPresent(DataFormats.Text) Then
+        If System.Windows.Forms.Clipboard.ContainsText(TextDataFormat.Text) Then
             MenuItems(MenuItems.Count - 1).Enabled = True
         Else
             MenuItems(MenuItems.Count - 1).Enabled = False
@@ -1239,8 +1241,7 @@ Public Class frmCal
     ''' form update is marshalled to the UI thread if needed.
     ''' </summary>
     Private Sub CalEnd(ByVal sender As Object)
-        m_nProcessCount_Cal -= 1
-        If m_nProcessCount_Cal = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_Cal) = 0 Then
             If Me.InvokeRequired Then
                 Me.Invoke(New m_SetForm_Delegate(AddressOf Me.End_Cal_SetForm))
             Else
@@ -1371,9 +1372,8 @@ Public Class frmCal
         m_fOwner.shortProcess_Moni_MDT(cProcM.nProcessIndex - 1) = shortMDT
         m_fOwner.shortProcess_Moni_ARM(cProcM.nProcessIndex - 1) = shortARM
 
-        m_nProcessCount_MoniValue -= 1
-        If m_nProcessCount_MoniValue = 0 Then
-            m_nProcessCount_MoniValue = m_cDraCtrls.Count
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
+            System.Threading.Interlocked.Add(m_nProcessCount_MoniValue, m_cDraCtrls.Count)
             Dim th As New System.Threading.Thread(AddressOf m_fOwner.SetMoniValue_ScrollMoni)
             th.Start(m_cProcess_CalAndMoni)
         End If
