@@ -1266,6 +1266,7 @@ Public Class frmCheck
             RemoveHandler .evtEnd, AddressOf End_Moni
             RemoveHandler .evtSetCheckData, AddressOf SetCheckData
             RemoveHandler .evtSetMoniValue, AddressOf SetMoniValue
+            RemoveHandler .evtCheckEnd, AddressOf CheckEnd
             m_sProcessMsg(.nProcessIndex - 1) = .sProcessMsg
             m_sProcessName = .sProcessName
         End With
@@ -1324,8 +1325,7 @@ Public Class frmCheck
     Private Sub CheckEnd(ByVal sender As Object)
         ' Counts down the devices that finished the check requested in btnCheck_Click. The last
         ' one restores the form on the UI thread.
-        m_nProcessCount_Check -= 1
-        If m_nProcessCount_Check = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_Check) = 0 Then
             If Me.InvokeRequired Then
                 Me.Invoke(New m_SetForm_Delegate(AddressOf End_Check_SetForm))
             Else
@@ -1448,8 +1448,7 @@ Public Class frmCheck
         ' Works as a barrier across devices. Each device counts down once per test, and only the
         ' last one to report for check nCheck fills the grid column. The column is therefore drawn
         ' once, with every device's results in place.
-        m_nProcessCount_Check -= 1
-        If m_nProcessCount_Check = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_Check) = 0 Then
             If Me.InvokeRequired Then
                 ' Invoke is synchronous, so the grid is filled on the UI thread before the counter
                 ' and flags are reset for the next test.
@@ -1555,8 +1554,7 @@ Public Class frmCheck
         ' Same barrier as SetCheckData. Each device's values are stored in the owner's slot
         ' nProcessIndex - 1. Only when the last device has reported is the counter reset and the
         ' owner's SetMoniValue_ScrollMoni started with the whole process array.
-        m_nProcessCount_MoniValue -= 1
-        If m_nProcessCount_MoniValue = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
             m_nProcessCount_MoniValue = m_cDraCtrls.Count()
             ' A new thread is started for each complete round. Thread.Start returns at once, so
             ' this handler does not wait for the owner's processing.
