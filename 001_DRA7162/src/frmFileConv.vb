@@ -366,14 +366,15 @@ Public Class frmFileConv
                 Call DispListView(Me.lvDest, m_cEnvironPersonal.sPath_FileConvCsv, m_cExtns.sCsv, 1)
 
             Next
-        Catch
+        Catch ex As Exception
+            If ex.Message <> "CANCEL" Then sMsg = ex.Message
         Finally
             '// 終端処理
             cFInfo = Nothing
 
         End Try
 
-        ' Always runs, even when the loop throws, because the Catch swallows the error. The form
+        ' Always runs, even when the loop throws, because the Catch keeps the error message. The form
         ' is re-enabled only here. sPath is the last file attempted, and it is named in the
         ' warning.
         Call Me.Invoke(New m_SetForm2S_Delegate(AddressOf FileConvEnd), New Object() {sMsg, sPath})
@@ -401,6 +402,9 @@ Public Class frmFileConv
         If sMsg = "It is not a file of this software" Then
             '// 読込ファイルがこのソフトウェアのファイルでないので処理終了
             MessageBox.Show(m_cLocRM.GetString("S007", Global_CI) & Chr(40) & Path.GetFileNameWithoutExtension(sSource) & Chr(41), _
+                            Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        ElseIf sMsg <> "OK" Then
+            MessageBox.Show(sMsg & Chr(40) & Path.GetFileNameWithoutExtension(sSource) & Chr(41), _
                             Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
 
