@@ -943,7 +943,7 @@ Public Class frmGraphTYCond
         MenuItems.Add(New MenuItem(m_cLocRM.GetString("CMenuEditPaste", Global_CI), _
                                    New EventHandler(AddressOf CMenuEditPaste)))
         ' Paste is the last item added. It is enabled only when the clipboard holds text.
-        If System.Windows.Forms.Clipboard.GetDataObject().GetDataPresent(DataFormats.Text) = True Then
+        If System.Windows.Forms.Clipboard.ContainsText(TextDataFormat.Text) = True Then
             MenuItems.Item(MenuItems.Count - 1).Enabled = True
         Else
             MenuItems.Item(MenuItems.Count - 1).Enabled = False
@@ -1369,8 +1369,7 @@ Public Class frmGraphTYCond
     ''' third call applies.
     ''' </summary>
     Private Sub SetGraphTYCond_OnMoni(ByVal sender As Object)
-        m_nProcessCount_SetGraphTY = m_nProcessCount_SetGraphTY - 1
-        If m_nProcessCount_SetGraphTY = 0 Then
+        If Interlocked.Decrement(m_nProcessCount_SetGraphTY) = 0 Then
             If Me.InvokeRequired Then
                 Me.Invoke(New m_SetForm_Delegate(AddressOf SetGraphTYCondAndClose))
             Else
@@ -1392,8 +1391,7 @@ Public Class frmGraphTYCond
         With CType(Owner, mdiMain)
             .shortProcess_Moni_MDT(cProcess.nProcessIndex - 1) = shortMDT
             .shortProcess_Moni_ARM(cProcess.nProcessIndex - 1) = shortARM
-            m_nProcessCount_MoniValue = m_nProcessCount_MoniValue - 1
-            If m_nProcessCount_MoniValue = 0 Then
+            If Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
                 m_nProcessCount_MoniValue = m_cDraCtrls.Count()
                 Dim cThread As System.Threading.Thread = _
                     New System.Threading.Thread(AddressOf .SetMoniValue_ScrollMoni)
