@@ -916,7 +916,7 @@ Public Class frmMeasCond
                     nInput = cChCond.cConstDra.GetBvNumber(s)
                     If nInput < 0 OrElse nInput > cChCond.cConstDra.GetBvCount - 1 Then
                         ' Exception
-                        s = m_cConst.GetBvString(cChCond.nBvNum)
+                        s = cChCond.cConstDra.GetBvString(cChCond.nBvNum)
                     Else
                         ' Update
                         cChCond.nBvNum = nInput
@@ -2113,7 +2113,7 @@ Public Class frmMeasCond
         MenuItems.Add(New MenuItem(m_cLocRM.GetString("CMenuEditCopy", Global_CI), New System.EventHandler(AddressOf CMenuEditCopy)))
         MenuItems.Add(New MenuItem(m_cLocRM.GetString("CMenuEditPaste", Global_CI), New System.EventHandler(AddressOf CMenuEditPaste)))
         ' Paste is the last item added and is enabled only when the clipboard holds text.
-        If Clipboard.GetDataObject.GetDataPresent(DataFormats.Text) = True Then
+        If Clipboard.ContainsText(TextDataFormat.Text) = True Then
             MenuItems.Item(MenuItems.Count - 1).Enabled = True
         Else
             MenuItems.Item(MenuItems.Count - 1).Enabled = False
@@ -2552,8 +2552,7 @@ Public Class frmMeasCond
     ''' When the last unit reports, monitoring is cancelled, and End_Moni then closes the form.
     ''' </summary>
     Private Sub SetDraEnd(ByVal sender As Object)
-        m_nProcessCount_SetDra -= 1
-        If m_nProcessCount_SetDra = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_SetDra) = 0 Then
             Cancel_Moni()
         End If
     End Sub
@@ -2644,8 +2643,7 @@ Public Class frmMeasCond
             m_fOwner.shortProcess_Moni_MDT(.nProcessIndex - 1) = shortMDT
             m_fOwner.shortProcess_Moni_ARM(.nProcessIndex - 1) = shortARM
         End With
-        m_nProcessCount_MoniValue -= 1
-        If m_nProcessCount_MoniValue = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
             m_nProcessCount_MoniValue = m_cDraCtrls.Count
             Dim trdMoni As New System.Threading.Thread(AddressOf m_fOwner.SetMoniValue_ScrollMoni)
             trdMoni.Start(m_cProcess_SetDraAndMoni)
