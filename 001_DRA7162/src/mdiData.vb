@@ -292,7 +292,7 @@ Public Class mdiData
 		RemoveHandler frmMe.FormClosed, AddressOf CloseChildFrom_GraphTY
 		' ボタンやメニュー項目設定
 		SetButtonAndMenu_ByChildForm(1)
-		SetEnabled_MenuWindow()
+		SetEnabled_MenuWindow(If(Array.IndexOf(MdiChildren, frmMe) >= 0, 1, 0))
 		Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
 		' The shared data entry is dropped only when this is the last graph for the key and no
 		' list window shows it.
@@ -347,7 +347,7 @@ Public Class mdiData
 		RemoveHandler frmMe.FormClosed, AddressOf CloseChildFrom_DataList
 		' ボタンやメニュー項目設定
 		SetButtonAndMenu_ByChildForm(1)
-		SetEnabled_MenuWindow()
+		SetEnabled_MenuWindow(If(Array.IndexOf(MdiChildren, frmMe) >= 0, 1, 0))
 		Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
 		' Only one list exists per key, so the entry is dropped when no graph for the key remains.
 		If GetViewBoolean(m_sMark_GraphTY, sKey, False) = False Then
@@ -382,7 +382,7 @@ Public Class mdiData
 				Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
 				Dim cRef As clsDataInfo = m_cDataInfos.ItemByKey(sKey)
 				SetDataInfo_ForExtractionGraphTY(c, cRef, nStartPoint, nEndPoint)
-				OpenChildForm_GraphTY(c)
+				OpenChildForm_GraphTY(c, frmMe)
 		End Select
 	End Sub
 
@@ -401,12 +401,13 @@ Public Class mdiData
 			.cDraConds = m_cDataInfos.ItemByKey(sKey).cDraConds
 			.cDraCtrls = Nothing
 			.blnXMoniSet = False
-			.Text = m_cLocRM.GetString("S004", Global_CI) & " - " & m_cLocRM.GetString("S002", Global_CI) & " - " & System.IO.Path.GetFileNameWithoutExtension(sKey)
+			.Text = m_cLocRM.GetString("S004", Global_CI) & " - " & m_cLocRM.GetString("S002", Global_CI) & " - " & System.IO.Path.GetFileNameWithoutExtension(System.Text.RegularExpressions.Regex.Replace(sKey, "(/\d+)+$", ""))
 
 			AddHandler .FormClosed, AddressOf Closed_GraphTYCond
 			AddHandler .evtChange, AddressOf Change_GraphTYCond
 			.ShowDialog(Me)
 		End With
+		frmTempGraphTYCond.Dispose()
 		frmTempGraphTYCond = Nothing
 
 	End Sub
@@ -542,13 +543,16 @@ Public Class mdiData
 		Dim sKey As String
 
 		' Builds the extracted key by appending a number to the whole source key. The number is
-		' the second "/" segment plus one. Example: "x" gives "x/1", and "x/1" gives "x/1/2".
-		Dim sKeys() As String = cDataInfoRef.sKey.Split("/"c)
-		If sKeys.Length = 1 Then
-			sKey = cDataInfoRef.sKey & "/" & "1"
-		Else
-			sKey = cDataInfoRef.sKey & "/" & (Integer.Parse(sKeys(1)) + 1).ToString
-		End If
+		' the first "/n" suffix plus one (a path here may hold "/" too). Example: "x" gives "x/1",
+		' and "x/1" gives "x/1/2". If that key is already in use, the number is raised until the
+		' key is free.
+		Dim mSuffix As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(cDataInfoRef.sKey, "/(\d+)(/\d+)*$")
+		Dim nNo As Integer = If(mSuffix.Success, Integer.Parse(mSuffix.Groups(1).Value) + 1, 1)
+		sKey = cDataInfoRef.sKey & "/" & nNo.ToString
+		Do While m_cDataInfos.ItemByKey(sKey) IsNot Nothing
+			nNo += 1
+			sKey = cDataInfoRef.sKey & "/" & nNo.ToString
+		Loop
 
 		' 新しいcDataInfoObjectを生成
 		cDataInfo = New clsDataInfo
@@ -849,9 +853,13 @@ Public Class mdiData
 	End Sub
 
 	Private Sub SetEnabled_MenuWindow()
+		SetEnabled_MenuWindow(0)
+	End Sub
+
+	Private Sub SetEnabled_MenuWindow(ByVal nForm As Integer)
 
 		' Only graph and list children count toward enabling the window commands.
-		If (GetCount_ChildForm(m_sMark_GraphTY) + GetCount_ChildForm(m_sMark_DataList)) = 0 Then
+		If (GetCount_ChildForm(m_sMark_GraphTY) + GetCount_ChildForm(m_sMark_DataList)) <= nForm Then
 			' 0枚
 			menuWindowCascade.Enabled = False
 			menuWindowTileVerticle.Enabled = False
