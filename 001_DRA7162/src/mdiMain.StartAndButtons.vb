@@ -910,11 +910,14 @@ Partial Public Class mdiMain
             RemoveHandler .evtDoubleClick, AddressOf DoubleClick_GraphTY
             RemoveHandler .FormClosed, AddressOf Close_GraphTY
 
-            SetEnabled_MenuWindow()
-
             ' This removes the closed window's conditions from m_cGraphTYConds, the list
             ' Open_ChildForm_OnStart opens graphs from.
             m_cGraphTYConds.RemoveBykey(DirectCast(.Tag, clsChildTag).nIndex)
+
+            ' The closing window is still among the MDI children, so its tag is cleared to
+            ' keep it out of the graph count.
+            .Tag = Nothing
+            SetEnabled_MenuWindow()
 
             ResetIcon(.Icon)
 
