@@ -19,6 +19,8 @@ Partial Public Class mdiMain
         Dim sHedDataDir As String = Path.Combine(m_cEnvironPersonal.sPath_ForWrite, (m_cEnvironPersonal.sFileName & m_cExtns.sHed))
         Dim sDatDataDir As String = Path.Combine(m_cEnvironPersonal.sPath_ForWrite, (m_cEnvironPersonal.sFileName & m_cExtns.sDat))
         Dim sngDt As Single = m_cSetCond.cDraConds.ItemByKey(1).cCommonCond.GetSampleClockSec()
+        Dim blnHedMoved As Boolean = False
+        Dim blnDatMoved As Boolean = False
 
         Try
             '-- 計測経過時間を更新 --'
@@ -60,10 +62,12 @@ Partial Public Class mdiMain
             '-- テンポラリデータ⇒データフォルダに移動 --'
 
             File.Move(sHedTemp, sHedDataDir)
+            blnHedMoved = True
             ' The data files are moved only after both temporary files are fully written.
             ' File.Move throws if a destination file already exists, and the Catch block then
             ' runs.
             File.Move(sDatTemp, sDatDataDir)
+            blnDatMoved = True
             ' The temporary folder is emptied and recreated, so the next read starts without
             ' leftover per-channel temporary files.
             If Directory.Exists(m_sTempPath) Then
@@ -80,10 +84,11 @@ Partial Public Class mdiMain
             SetGraph_MoniOrGraph_Setting()
 
         Catch
-            ' On any failure both the destination and temporary header/data files are deleted, so
-            ' no half-written pair is left behind.
-            If File.Exists(sDatDataDir) Then File.Delete(sDatDataDir)
-            If File.Exists(sHedDataDir) Then File.Delete(sHedDataDir)
+            ' On any failure the temporary header/data files are deleted, and a header moved here
+            ' without its data file is removed, so no half-written pair is left behind.
+            If blnHedMoved AndAlso Not blnDatMoved Then
+                If File.Exists(sHedDataDir) Then File.Delete(sHedDataDir)
+            End If
             If File.Exists(sDatTemp) Then File.Delete(sDatTemp)
             If File.Exists(sHedTemp) Then File.Delete(sHedTemp)
             sMsg = "NG"
