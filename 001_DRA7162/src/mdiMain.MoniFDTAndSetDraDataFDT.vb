@@ -509,9 +509,8 @@ Partial Public Class mdiMain
             m_shortProcess_Moni_ARM(.nProcessIndex - 1) = shortARM
 
         End With
-        m_nProcessCount_MoniValue -= 1
 
-        If m_nProcessCount_MoniValue = 0 Then
+        If System.Threading.Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
             ' The countdown is reset before drawing starts, so the next round of samples is
             ' counted afresh.
             m_nProcessCount_MoniValue = m_cDraCtrls.Count
