@@ -119,8 +119,9 @@ Partial Public Class mdiMain
             If m_nNumOfMoniData > m_nNumOfMoniData_Max Then
                 'nNumOfMoniData_Max以上になったらグラフをリセットする
                 m_nNumOfMoniData = 0
-                ' Hitting the count limit clears the points but keeps m_dateMoniStartTime. Passing
+                ' Hitting the count limit clears the points and restarts m_dateMoniStartTime. Passing
                 ' the X maximum, below, also restarts the clock.
+                m_dateMoniStartTime = Date.Now
                 m_cMoniDatas.SetNumOfData(m_nNumOfMoniData, True)
                 SetGraph_Moni_Setting()
 
@@ -149,8 +150,7 @@ Partial Public Class mdiMain
 
         m_bytProcess_Moni_Data(cProcess.nProcessIndex - 1) = bytData
 
-        m_nProcessCount_MoniValue -= 1
-        If m_nProcessCount_MoniValue <> 0 Then
+        If Interlocked.Decrement(m_nProcessCount_MoniValue) <> 0 Then
             Exit Sub
         End If
 
@@ -216,6 +216,12 @@ Partial Public Class mdiMain
             m_cMoniDatas.SetNumOfData(m_nNumOfMoniData + 1, True)
             m_nNumOfMoniData += 1
 
+            '説明テキストをセットする
+            m_cExpTexts.SetExplanatoryText_Moni(m_cDraConds, m_cMoniDatas, m_sFourHypen)
+
+            'グラフ関連
+            SetGraph_Moni_SetLineData()
+
             'スクロール関連
             If m_nNumOfMoniData > m_nNumOfMoniData_Max Then
                 'nNumOfMoniData_Max以上になったらグラフをリセットする
@@ -223,12 +229,6 @@ Partial Public Class mdiMain
                 m_cMoniDatas.SetNumOfData(m_nNumOfMoniData, True)
                 SetGraph_Moni_Setting()
             End If
-
-            '説明テキストをセットする
-            m_cExpTexts.SetExplanatoryText_Moni(m_cDraConds, m_cMoniDatas, m_sFourHypen)
-
-            'グラフ関連
-            SetGraph_Moni_SetLineData()
 
             'スクロール関連
             If m_nNumOfMoniData > m_nNumOfMoniData_Max Then
@@ -260,8 +260,7 @@ Partial Public Class mdiMain
         Dim cProcess As clsProcessM = CType(sender, clsProcessM)
         cProcess.nFlagMoni = 1
 
-        m_nProcessCount_MoniValue -= 1
-        If m_nProcessCount_MoniValue <> 0 Then
+        If Interlocked.Decrement(m_nProcessCount_MoniValue) <> 0 Then
             Exit Sub
         End If
 
