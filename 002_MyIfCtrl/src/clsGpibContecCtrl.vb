@@ -897,6 +897,9 @@ Public Class clsGpibContecCtrl : Inherits clsIfCtrl
             ' given. A Nothing command throws NullReferenceException at Length before any bus
             ' call.
             m_nRet = GpTalk(m_nCmd(0), sInCommand.Length, sInCommand)
+            If CheckRet("GpTalk", m_nRet, m_sErrText) = 1 Then
+                Throw New Exception(m_sErrText)
+            End If
 
         Catch
             Throw
@@ -921,8 +924,8 @@ Public Class clsGpibContecCtrl : Inherits clsIfCtrl
             m_nCmd(2) = m_nMyAddr
             ' Only m_blnRecvFinished ends this loop normally, and none of this method's lines set
             ' it True. The end of data must therefore be flagged elsewhere, for example within
-            ' CheckAscii, or an exception must leave the loop. The GpListen return code in m_nRet
-            ' plays no part in whether the loop continues.
+            ' CheckAscii, or an exception must leave the loop. A GpListen error code in m_nRet,
+            ' other than data receive over, raises an exception.
             While m_blnRecvFinished = False
                 ' A fresh 10000-space buffer on each pass restores full capacity after the
                 ' Substring below shortened sTmp. It also resets nLength to 10000 as the capacity
@@ -933,6 +936,9 @@ Public Class clsGpibContecCtrl : Inherits clsIfCtrl
                 ' GpListen reports. sTmp is filled in place, because a Declare passes a ByVal
                 ' String in a way that lets the callee write into it.
                 m_nRet = GpListen(m_nCmd(0), nLength, sTmp)
+                If CheckRet("GpListen", m_nRet, m_sErrText) = 1 AndAlso (m_nRet And &HFF) <> &H80 Then
+                    Throw New Exception(m_sErrText)
+                End If
                 ' Substring throws ArgumentOutOfRangeException if nLength comes back negative or
                 ' above 10000, so the reported count must stay within the buffer just allocated.
                 ' Example: a reply of 12 characters leaves sTmp holding just those 12.
