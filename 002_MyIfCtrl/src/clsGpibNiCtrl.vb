@@ -84,12 +84,12 @@ Public Class clsGpibNiCtrl
             m_cDeviceCtrl.SerialPoll()
             RaiseEvent evtServiceRequest(Me, CInt(e.Status))
 
+        Catch ex As System.Exception
+            ' Errors are not passed on into the driver's callback thread.
+        Finally
             'このコールバック関数は終了すると再起動されるため、フラグは立てる必要がない
             'コールバック関数の待受以降はだれでも実行できる
             e.SetReenableMask(GpibStatusFlags.DeviceServiceRequest)
-
-        Catch ex As System.Exception
-            Throw
         End Try
     End Sub
 
