@@ -173,17 +173,25 @@ Partial Public Class clsModemCtrl
         Dim tmpByte() As Byte
         Dim sIn As String = String.Empty
         Dim nInCount As Integer = 0
+        Dim swWait As Stopwatch = Stopwatch.StartNew()
         m_blnRecvFinished = False
 
         Try
-            ' The loop spins without sleeping until a result line sets m_blnRecvFinished.
+            ' The loop runs until a result line sets m_blnRecvFinished; a wait longer than
+            ' ReadTimeout without new bytes throws TimeoutException.
             Do Until m_blnRecvFinished = True
                 If m_cCommCtrl.BytesToRead > 0 Then
+                    swWait.Reset()
+                    swWait.Start()
                     ' The buffer is refilled each pass; trailing null padding is trimmed off.
                     ReDim tmpByte(m_nByte - 1)
                     nInCount = m_cCommCtrl.Read(tmpByte, 0, m_nByte)
                     sIn = m_cAscEncode.GetString(tmpByte).Trim(m_chrNull)
                     CheckAscii_ForModem(sIn, nInCount)
+                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
+                    Throw New TimeoutException()
+                Else
+                    Thread.Sleep(1)
                 End If
             Loop
         Catch

@@ -2,6 +2,7 @@ Option Explicit On
 Option Strict On
 
 Imports System.IO.Ports
+Imports System.Diagnostics
 
 ''' <summary>
 '''被測定装置類を一元制御するためのクラスです．
@@ -139,14 +140,17 @@ Public Class clsRsCtrl
         Dim sRes As String = String.Empty
         Dim nRecvCount As Integer = 0
         Dim bytBuf() As Byte
+        Dim swWait As Stopwatch = Stopwatch.StartNew()
         m_blnRecvFinished = False
 
         Try
             Do Until m_blnRecvFinished = True
-                ' Read runs only when bytes are waiting, so ReadTimeout does not end this loop.
-                ' The loop ends only when CheckAscii sets m_blnRecvFinished or an exception
-                ' escapes.
+                ' Read runs only when bytes are waiting; a wait longer than ReadTimeout without
+                ' new bytes throws TimeoutException. The loop ends when CheckAscii sets
+                ' m_blnRecvFinished or an exception escapes.
                 If m_cCommCtrl.BytesToRead > 0 Then
+                    swWait.Reset()
+                    swWait.Start()
                     ' A fresh zeroed buffer on each pass keeps bytes from an earlier chunk out of
                     ' the decoded text.
                     ReDim bytBuf(m_nByte - 1)
@@ -155,6 +159,10 @@ Public Class clsRsCtrl
                     ' become "?". nRecvCount carries the real length.
                     sRes = m_cAscEncode.GetString(bytBuf).Trim(m_chrNull)
                     CheckAscii(sRes, nRecvCount)
+                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
+                    Throw New TimeoutException()
+                Else
+                    System.Threading.Thread.Sleep(1)
                 End If
             Loop
         Catch
@@ -166,16 +174,23 @@ Public Class clsRsCtrl
     Public Overrides Sub ReadBinary()
         Dim bytBuf() As Byte
         Dim nRecvCount As Integer = 0
+        Dim swWait As Stopwatch = Stopwatch.StartNew()
         m_blnRecvFinished = False
 
         Try
             Do While m_blnRecvFinished = False
                 If m_cCommCtrl.BytesToRead > 0 Then
+                    swWait.Reset()
+                    swWait.Start()
                     ReDim bytBuf(m_nByte - 1)
                     nRecvCount = m_cCommCtrl.Read(bytBuf, 0, m_nByte)
                     ' CheckBinary gets the full buffer; only the first nRecvCount bytes are new
                     ' data.
                     CheckBinary(bytBuf, nRecvCount)
+                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
+                    Throw New TimeoutException()
+                Else
+                    System.Threading.Thread.Sleep(1)
                 End If
             Loop
         Catch
