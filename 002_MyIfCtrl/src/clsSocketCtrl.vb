@@ -110,6 +110,9 @@ Public Class clsSocketCtrl
         Catch
             ' Every failure in this block, ping included, reaches the caller only as
             ' NOT_CONNECT_ERROR.
+            If m_cTcpClientCtrl IsNot Nothing Then
+                m_cTcpClientCtrl.Close()
+            End If
             Throw New Exception("NOT_CONNECT_ERROR")
         End Try
     End Sub
@@ -118,11 +121,13 @@ Public Class clsSocketCtrl
     ''' ストリームとソケットを閉じる
     ''' </summary>
     Public Overrides Sub Close()
-        ' Only the client is checked, because the stream exists whenever the client does. Clearing
-        ' the client lets Close be called again.
+        ' The stream is checked separately, because a failed connect leaves a client without a
+        ' stream. Clearing the client lets Close be called again.
         If m_cTcpClientCtrl IsNot Nothing Then
-            m_cNetworkStream.Close()
-            m_cNetworkStream.Dispose()
+            If m_cNetworkStream IsNot Nothing Then
+                m_cNetworkStream.Close()
+                m_cNetworkStream.Dispose()
+            End If
             m_cTcpClientCtrl.Close()
             m_cTcpClientCtrl = Nothing
         End If
@@ -189,13 +194,16 @@ Public Class clsSocketCtrl
 
         Try
 
-            ' Ends only when CheckAscii sets m_blnRecvFinished. A read timeout makes Read throw,
-            ' which is reported as COMMUNICATION_ERROR.
+            ' Ends when CheckAscii sets m_blnRecvFinished. A read timeout or a closed connection
+            ' is reported as COMMUNICATION_ERROR.
             While m_blnRecvFinished = False
                 ' A fresh buffer on each pass keeps bytes from an earlier, longer read out of this
                 ' one.
                 ReDim ReadByte(m_nByte - 1)
                 nRecvLength = m_cNetworkStream.Read(ReadByte, 0, m_nByte)
+                If nRecvLength = 0 Then
+                    Throw New Exception
+                End If
 
                 'ASCIIデータに変換
                 sWork = m_cAscEncode.GetString(ReadByte)
@@ -229,6 +237,9 @@ Public Class clsSocketCtrl
             While m_blnRecvFinished = False
                 ReDim bytRead(m_nByte - 1)
                 nRecvLength = m_cNetworkStream.Read(bytRead, 0, m_nByte)
+                If nRecvLength = 0 Then
+                    Throw New Exception
+                End If
 
                 ' The buffer is always m_nByte long, so CheckBinary must use only the first
                 ' nRecvLength bytes.
