@@ -87,8 +87,8 @@ Public Class clsItemDouble
         dblMax = m_dblMaxDefault
         For ii = nIndexF To nIndexL
             If m_Dat(ii) <> m_dblHoleData Then
+                If m_Dat(ii) > dblMax Then nIndex = ii
                 dblMax = Math.Max(dblMax, m_Dat(ii))
-                nIndex = ii
             End If
         Next
     End Sub
@@ -101,8 +101,8 @@ Public Class clsItemDouble
         dblMin = m_dblMinDefault
         For ii = nIndexF To nIndexL
             If m_Dat(ii) <> m_dblHoleData Then
+                If m_Dat(ii) < dblMin Then nIndex = ii
                 dblMin = Math.Min(dblMin, m_Dat(ii))
-                nIndex = ii
             End If
         Next
     End Sub
