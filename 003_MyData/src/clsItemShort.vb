@@ -77,8 +77,10 @@ Public Class clsItemShort
         shortMax = -32768
         For ii = nIndexF To nIndexL
             If m_Dat(ii) <> m_shortHoleData Then
-                shortMax = Math.Max(shortMax, m_Dat(ii))
-                nIndex = ii
+                If nIndex = -1 OrElse m_Dat(ii) > shortMax Then
+                    shortMax = m_Dat(ii)
+                    nIndex = ii
+                End If
             End If
         Next
     End Sub
@@ -92,8 +94,10 @@ Public Class clsItemShort
         shortMin = 32767
         For ii = nIndexF To nIndexL
             If m_Dat(ii) <> m_shortHoleData Then
-                shortMin = Math.Min(shortMin, m_Dat(ii))
-                nIndex = ii
+                If nIndex = -1 OrElse m_Dat(ii) < shortMin Then
+                    shortMin = m_Dat(ii)
+                    nIndex = ii
+                End If
             End If
         Next
     End Sub
