@@ -144,7 +144,7 @@ Public Class clsLabel
             s &= sText & ","
 
             s &= m_cFont.Name.ToString & ","
-            s &= m_cFont.Size.ToString & ","
+            s &= m_cFont.Size.ToString(System.Globalization.CultureInfo.InvariantCulture) & ","
             s &= CInt(m_cFont.Style).ToString & ","
 
             s &= m_tColor.ToArgb.ToString
@@ -168,7 +168,7 @@ Public Class clsLabel
             Me.m_sKey = v(0)
             Me.m_sText = v(1)
             ' v(4) is the integer style written by GetStringFromProperties.
-            Me.m_cFont = New Font(v(2), Single.Parse(v(3)), CType(CInt(v(4)), FontStyle))
+            Me.m_cFont = New Font(v(2), Single.Parse(v(3), System.Globalization.CultureInfo.InvariantCulture), CType(CInt(v(4)), FontStyle))
             Me.m_tColor = Color.FromArgb(Integer.Parse(v(5)))
 
 
