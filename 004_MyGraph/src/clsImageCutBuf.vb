@@ -20,6 +20,7 @@ Public Class clsImageCutBuf
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_blnDisposed = False Then
             m_tRect = Nothing
+            If m_cBufImage IsNot Nothing Then m_cBufImage.Dispose()
             m_cBufImage = Nothing
 
             m_blnDisposed = True
@@ -77,6 +78,7 @@ Public Class clsImageCutBuf
     Private Sub SetImageSize()
 
         If m_cBufImage Is Nothing = False Then
+            m_cBufImage.Dispose()
             m_cBufImage = Nothing
         End If
         ' A Rect with zero width or height makes the Bitmap constructor throw ArgumentException.

@@ -18,8 +18,9 @@ Public Class clsLine : Implements IDisposable
     Private m_tColorTransparent As Color = Color.White
 
     ''' <summary>
-    ''' Only drops references. Pens and brushes are created and disposed inside each draw call, so
-    ''' nothing else is held. A second call does nothing.
+    ''' Disposes the image cut buffers and drops the other references. Pens and brushes are
+    ''' created and disposed inside each draw call, so nothing else is held. A second call does
+    ''' nothing.
     ''' </summary>
     Sub Dispose() Implements IDisposable.Dispose
         If m_blnDisposed = False Then
@@ -27,6 +28,8 @@ Public Class clsLine : Implements IDisposable
             m_cLineMark = Nothing
             m_cMoniMark = Nothing
             m_cLineEndMark = Nothing
+            If m_cMoniMarkImageCutBuf IsNot Nothing Then m_cMoniMarkImageCutBuf.Dispose()
+            If m_cLineEndMarkImageCutBuf IsNot Nothing Then m_cLineEndMarkImageCutBuf.Dispose()
             m_cMoniMarkImageCutBuf = Nothing
             m_cLineEndMarkImageCutBuf = Nothing
             m_blnDisposed = True
