@@ -355,7 +355,7 @@ Public Class clsLine : Implements IDisposable
         ' Drawing starts from rectMoniMark, so DrawMoniMarkPreCut must run first for the same
         ' point. If the rectangle's top-left is negative, the mark is skipped, matching the
         ' skipped paste.
-        If m_nLineEndMarkSize = 0 Then Exit Sub
+        If m_nMoniMarkSize = 0 Then Exit Sub
 
         If GetUnderZero(rectMoniMark.Left, rectMoniMark.Top) Then Exit Sub
 
@@ -363,7 +363,7 @@ Public Class clsLine : Implements IDisposable
         Dim bmp As Bitmap
         Dim g As Graphics
 
-        rectSrc = New Rectangle(0, 0, m_nLineMarkSizeD, m_nLineMarkSizeD)
+        rectSrc = New Rectangle(0, 0, m_nMoniMarkSizeD, m_nMoniMarkSizeD)
 
         bmp = New Bitmap(rectMoniMark.Width, rectMoniMark.Height)
 
@@ -572,6 +572,7 @@ Public Class clsLine : Implements IDisposable
             Case eLineStyles.nDash
         End Select
         Gr.DrawLines(lp, nPointArray)
+        lp.Dispose()
         lp = Nothing
     End Sub
 
