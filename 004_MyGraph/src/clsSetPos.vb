@@ -74,15 +74,15 @@ Public Class clsSetPos
             Case 3
                 sngX = sngX - cSize.Width * sngCosTheta / 2
             Case 4
-                sngX = sngX - (cSize.Width * sngCosTheta / 2 + cSize.Height * sngSinTheta / 2)
+                sngX = sngX - (cSize.Width * sngCosTheta / 2 - cSize.Height * sngSinTheta / 2)
             Case 5
-                sngX = sngX - (cSize.Width * sngCosTheta / 2 + cSize.Height * sngSinTheta)
+                sngX = sngX - (cSize.Width * sngCosTheta / 2 - cSize.Height * sngSinTheta)
             Case 6
                 sngX = sngX - cSize.Width * sngCosTheta
             Case 7
-                sngX = sngX - (cSize.Width * sngCosTheta + cSize.Height * sngSinTheta / 2)
+                sngX = sngX - (cSize.Width * sngCosTheta - cSize.Height * sngSinTheta / 2)
             Case 8
-                sngX = sngX - (cSize.Width * sngCosTheta + cSize.Height * sngSinTheta)
+                sngX = sngX - (cSize.Width * sngCosTheta - cSize.Height * sngSinTheta)
         End Select
         Select Case nP
             Case 0
@@ -94,15 +94,15 @@ Public Class clsSetPos
             Case 1
                 sngY = sngY - cSize.Height * sngCosTheta / 2
             Case 4
-                sngY = sngY - (cSize.Height * sngCosTheta / 2 - cSize.Width / 2 * sngSinTheta)
+                sngY = sngY - (cSize.Height * sngCosTheta / 2 + cSize.Width / 2 * sngSinTheta)
             Case 7
-                sngY = sngY - (cSize.Height * sngCosTheta / 2 - cSize.Width * sngSinTheta)
+                sngY = sngY - (cSize.Height * sngCosTheta / 2 + cSize.Width * sngSinTheta)
             Case 2
                 sngY = sngY - cSize.Height * sngCosTheta
             Case 5
-                sngY = sngY - (cSize.Height * sngCosTheta - cSize.Width / 2 * sngSinTheta)
+                sngY = sngY - (cSize.Height * sngCosTheta + cSize.Width / 2 * sngSinTheta)
             Case 8
-                sngY = sngY - (cSize.Height * sngCosTheta - cSize.Width * sngSinTheta)
+                sngY = sngY - (cSize.Height * sngCosTheta + cSize.Width * sngSinTheta)
         End Select
     End Sub
     Public Sub SetPos(ByVal g As Graphics, ByVal f As Font, ByVal s As String, ByVal nP As Integer, ByRef sngX As Single, ByRef sngY As Single, ByVal sngRotate As Single)
