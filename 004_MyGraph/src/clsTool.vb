@@ -20,6 +20,10 @@ Public Class clsTool
         sf.SetMeasurableCharacterRanges(r)
         Dim rg() As Region = Gr.MeasureCharacterRanges(s, cFont, tRect, sf)
         GetStringSizeF = New SizeF(rg(0).GetBounds(Gr).Width, rg(0).GetBounds(Gr).Height)
+        For Each reg As Region In rg
+            reg.Dispose()
+        Next
+        sf.Dispose()
     End Function
 
     Friend Function GetStringSizeF(ByVal Gr As Graphics, ByVal cFont As Font, ByVal s As String) As SizeF
@@ -31,6 +35,10 @@ Public Class clsTool
         ' greater height.
         Dim rg() As Region = Gr.MeasureCharacterRanges(s, cFont, Gr.ClipBounds, sf)
         GetStringSizeF = New SizeF(rg(0).GetBounds(Gr).Width, rg(0).GetBounds(Gr).Height)
+        For Each reg As Region In rg
+            reg.Dispose()
+        Next
+        sf.Dispose()
     End Function
 
     Friend Function GetAscentRatio(ByVal cFont As Font) As Single
@@ -41,5 +49,6 @@ Public Class clsTool
         ' Both metrics are in font design units, so the ratio is unitless; "/" divides as Double,
         ' so ascent 1600 over spacing 2000 gives 0.8, not 0.
         GetAscentRatio = CSng(fCellAscent / fSpacing)
+        fmFamily.Dispose()
     End Function
 End Class
