@@ -574,9 +574,11 @@ Public Class clsChartTY
         SetLineDataMaxMin(sngX, sngY)
         If CheckScale(m_cXAxis, sngXmax, sngXmin) OrElse _
            CheckScale(m_cYAxis, sngYmax, sngYmin) Then
+            DrawMoniSet(sngX, sngY)
             nDrawType = clsConst.eDrawType.nAllAndMoniPoint
+        Else
+            nDrawType = CInt(DrawMoniSet(sngX, sngY))
         End If
-        nDrawType = CInt(DrawMoniSet(sngX, sngY))
 
         Draw(nDrawType)
 

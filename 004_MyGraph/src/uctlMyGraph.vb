@@ -500,8 +500,8 @@ Public Class uctlMyGraph
 
     End Sub
     ''' <summary>
-    ''' The m_blnPaint flag set here is cleared at the end of pictGraph_Paint, which Update runs
-    ''' synchronously.
+    ''' The m_blnPaint flag set here is cleared once Update returns, whether or not Update ran
+    ''' pictGraph_Paint.
     ''' </summary>
     Private Sub pictGraph_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles pictGraph.Resize
         If Me.DesignMode Then Exit Sub
@@ -510,6 +510,7 @@ Public Class uctlMyGraph
         m_blnPaint = True
         pictGraph.Invalidate()
         pictGraph.Update()
+        m_blnPaint = False
 
 
     End Sub
@@ -541,6 +542,7 @@ Public Class uctlMyGraph
             ' drawn.
             Gr = pictGraph.CreateGraphics
             Draw(Gr)
+            Gr.Dispose()
             Return
         End If
 
@@ -696,15 +698,15 @@ L0:
             Case 3  'CO
                 sngX = sngX - cSize.Width * sngCos / 2
             Case 4  'CC
-                sngX = sngX - (cSize.Width * sngCos / 2 + cSize.Height * sngSin / 2)
+                sngX = sngX - (cSize.Width * sngCos / 2 - cSize.Height * sngSin / 2)
             Case 5 'CI
-                sngX = sngX - (cSize.Width * sngCos / 2 + cSize.Height * sngSin)
+                sngX = sngX - (cSize.Width * sngCos / 2 - cSize.Height * sngSin)
             Case 6  'RO
                 sngX = sngX - cSize.Width * sngCos
             Case 7  'RC
-                sngX = sngX - (cSize.Width * sngCos + cSize.Height * sngSin / 2)
+                sngX = sngX - (cSize.Width * sngCos - cSize.Height * sngSin / 2)
             Case 8  'RI
-                sngX = sngX - (cSize.Width * sngCos + cSize.Height * sngSin)
+                sngX = sngX - (cSize.Width * sngCos - cSize.Height * sngSin)
         End Select
 
         Select Case nP
@@ -717,21 +719,21 @@ L0:
             Case 1  'CL
                 sngY = sngY - cSize.Height * sngCos / 2
             Case 4  'CC
-                sngY = sngY - (cSize.Height * sngCos / 2 - cSize.Width / 2 * sngSin)
+                sngY = sngY - (cSize.Height * sngCos / 2 + cSize.Width / 2 * sngSin)
             Case 7  'RC
-                sngY = sngY - (cSize.Height * sngCos / 2 - cSize.Width * sngSin)
+                sngY = sngY - (cSize.Height * sngCos / 2 + cSize.Width * sngSin)
             Case 2  'LI
                 sngY = sngY - cSize.Height * sngCos
             Case 5  'CI
-                sngY = sngY - (cSize.Height * sngCos - cSize.Width / 2 * sngSin)
+                sngY = sngY - (cSize.Height * sngCos + cSize.Width / 2 * sngSin)
             Case 8  'RI
-                sngY = sngY - (cSize.Height * sngCos - cSize.Width * sngSin)
+                sngY = sngY - (cSize.Height * sngCos + cSize.Width * sngSin)
         End Select
     End Sub
     Protected Sub SetPos(ByVal g As Graphics, ByVal f As Font, ByVal s As String, ByVal nP As Integer, ByRef sngX As Single, ByRef sngY As Single, ByVal sngRotate As Single)
         Dim cSize As SizeF
         cSize = g.MeasureString(s, f)
-        SetPos(g.MeasureString(s, f), s, nP, sngX, sngY)
+        SetPos(g.MeasureString(s, f), s, nP, sngX, sngY, sngRotate)
     End Sub
 
     Protected Sub SetPos(ByVal cSize As Size, ByVal nP As Integer, ByRef nX As Integer, ByRef nY As Integer)
@@ -768,7 +770,8 @@ L0:
     '時系列データ描画関連（モニター用）
     Public Sub SetMoniData()
 
-        ' Converts each line's latest monitor sample to pixels and draws only the marks. The
+        ' Converts each line's latest monitor sample to pixels and draws the marks, or everything
+        ' when an axis was extended. The
         ' running extents only grow here. OrElse skips the Y check when X already reported a
         ' change, so Y is checked again on a later call.
         SetLineDataMaxMin(m_sngMoniX, m_sngMoniY)
@@ -778,12 +781,15 @@ L0:
             OrElse _
            CheckScale(m_cYAxis, sngYmax, sngYmin) _
             Then
+            DrawMoniSet(m_sngMoniX, m_sngMoniY)
             nDrawType = clsConst.eDrawType.nAllAndMoniPoint
+        Else
+            nDrawType = DrawMoniSet(m_sngMoniX, m_sngMoniY)
         End If
 
-        nDrawType = DrawMoniSet(m_sngMoniX, m_sngMoniY)
-
-        Draw(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Draw(Gr)
+        End Using
 
         RaiseEvent evtSetMoniDataEnd(Me)
     End Sub
@@ -851,7 +857,9 @@ L0:
 
         End If
 
-        Draw(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Draw(Gr)
+        End Using
         RaiseEvent evtSetLineDataEnd(Me)
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -866,7 +874,7 @@ L0:
 
     End Sub
     ''' <summary>
-    ''' Counts lines whose previous sample still maps to the stored previous pixel. nNone is
+    ''' Counts lines whose new sample maps to the stored previous pixel. nNone is
     ''' returned only when every line does so. On the first point nothing is counted, so the result
     ''' is nLine unless there are no lines.
     ''' </summary>
@@ -883,8 +891,8 @@ L0:
             Else
                 GetPointFromPhysic(sngX(i), sngY(i), nCurrGX(i), nCurrGY(i))
                 GetPointFromPhysic(sngLastX(i), sngLastY(i), nLX, nLY)
-                If nLX = nLastGX(i) AndAlso _
-                   nLY = nLastGY(i) Then
+                If nCurrGX(i) = nLastGX(i) AndAlso _
+                   nCurrGY(i) = nLastGY(i) Then
                     nSamePoint = nSamePoint + 1
                 End If
             End If
@@ -957,7 +965,9 @@ L0:
         End If
 
         '描画処理
-        Draw(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Draw(Gr)
+        End Using
 
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -987,7 +997,9 @@ L0:
 
         '描画処理
         nDrawType = clsConst.eDrawType.nAll
-        Draw(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Draw(Gr)
+        End Using
 
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -1084,8 +1096,9 @@ L0:
         End If
     End Sub
     ''' <summary>
-    ''' Does nothing until Setting has run. When the bitmap is missing or the wrong size, the mode
-    ''' becomes nSetting or nAll whatever was asked for. The new bitmap is blank, and the
+    ''' Does nothing until Setting has run. When the bitmap is missing, or the wrong size for a
+    ''' non-empty client area, the mode becomes nSetting or nAll whatever was asked for. The new
+    ''' bitmap is blank, and the
     ''' incremental modes only add to what is already on it. nImage skips drawing and just copies
     ''' the bitmap to Gr.
     ''' </summary>
@@ -1102,8 +1115,9 @@ L0:
             m_cLines.ImageCutBufSetSourceImage(m_imgBase)
             m_cRefLines.ImageCutBufSetSourceImage(m_imgBase)
 
-        ElseIf m_imgBase.Width <> pictGraph.ClientRectangle.Width OrElse _
-                m_imgBase.Height <> pictGraph.ClientRectangle.Height Then
+        ElseIf (m_imgBase.Width <> pictGraph.ClientRectangle.Width OrElse _
+                m_imgBase.Height <> pictGraph.ClientRectangle.Height) AndAlso _
+                pictGraph.ClientRectangle.Width > 0 AndAlso pictGraph.ClientRectangle.Height > 0 Then
             nDrawType = clsConst.eDrawType.nAll
             ' The line cut buffers are repointed just below because they still reference the
             ' bitmap disposed here.
@@ -1372,10 +1386,12 @@ L0:
 
             cSize = Gr.MeasureString(s, cLabel.cFont)
             SetPos(cSize, s, cLabel.nPosNum, sngX, sngY)
-            Gr.DrawString(s, _
-                               cLabel.cFont, _
-                               New SolidBrush(cLabel.tColor), _
-                               sngX + cLabel.sngPixelMoveX, sngY + cLabel.sngPixelMoveY)
+            Using cBrush As New SolidBrush(cLabel.tColor)
+                Gr.DrawString(s, _
+                                   cLabel.cFont, _
+                                   cBrush, _
+                                   sngX + cLabel.sngPixelMoveX, sngY + cLabel.sngPixelMoveY)
+            End Using
             sngVal = sngVal + m_cXScale.sngStep
             s = sngVal.ToString(sFormat)
             ' Rounding through the display format keeps Single error from building up, e.g. with
@@ -1401,10 +1417,12 @@ L0:
             Dim cSize As SizeF
             cSize = Gr.MeasureString(s, cLabel.cFont)
             SetPos(cSize, s, cLabel.nPosNum, sngX, sngY)
-            Gr.DrawString(s, _
-                               cLabel.cFont, _
-                               New SolidBrush(cLabel.tColor), _
-                               sngX + cLabel.sngPixelMoveX, sngY + cLabel.sngPixelMoveY)
+            Using cBrush As New SolidBrush(cLabel.tColor)
+                Gr.DrawString(s, _
+                                   cLabel.cFont, _
+                                   cBrush, _
+                                   sngX + cLabel.sngPixelMoveX, sngY + cLabel.sngPixelMoveY)
+            End Using
             sngVal = sngVal + m_cYScale.sngStep
             s = sngVal.ToString(sFormat)
             sngVal = Single.Parse(s)
@@ -1451,11 +1469,13 @@ L0:
                         sngY = m_tPlotRect.Top + m_tPlotRect.Height + sg.Height * 1.0
 
                         'ダミー描画
-                        Gr.DrawString(cLabel.sText, _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngX, _
-                                           sngY)
+                        Using cBrush As New SolidBrush(cLabel.tColor)
+                            Gr.DrawString(cLabel.sText, _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngX, _
+                                               sngY)
+                        End Using
 
                     'ここまで
                     Case "Y"
@@ -1471,7 +1491,7 @@ L0:
                         Dim sngSpaceX(s2.Length) As Single
                         For n As Integer = 0 To cStrings.Length - 2
                             cStrings(n) = s2.Substring(n, 1)
-                            sngSizeWTAll(n) = Gr.MeasureString(cStrings(0), cLabel.cFont).Width
+                            sngSizeWTAll(n) = Gr.MeasureString(cStrings(n), cLabel.cFont).Width
 
                         Next n
                         '丸の部分
@@ -1489,11 +1509,13 @@ L0:
 
                         Dim sngY As Single = m_tPlotRect.Top + (m_tPlotRect.Height - sgLL.Width) / 2
                         For n As Integer = 0 To cStrings.Length - 1
-                            Gr.DrawString(cStrings(n), _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngSizeH + sngSpaceX(n), _
-                                           sngY + sngSizeW * n)
+                            Using cBrush As New SolidBrush(cLabel.tColor)
+                                Gr.DrawString(cStrings(n), _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngSizeH + sngSpaceX(n), _
+                                               sngY + sngSizeW * n)
+                            End Using
 
                         Next n
                         '数式に変化
@@ -1526,11 +1548,13 @@ L0:
                         sngXs = m_tPlotRect.Left
                         sngYs = m_tPlotRect.Top - sg2.Height
                         'ダミー描画
-                        Gr.DrawString(cLabel.sText, _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngXs, _
-                                           sngYs)
+                        Using cBrush As New SolidBrush(cLabel.tColor)
+                            Gr.DrawString(cLabel.sText, _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngXs, _
+                                               sngYs)
+                        End Using
                     Case "TITLE_BOTTOM"
                         '下軸下を描画開始座標
                         Dim sg2 As SizeF = Gr.MeasureString(cLabel.sText, cLabel.cFont)
@@ -1540,11 +1564,13 @@ L0:
                         sngXs = m_tPlotRect.Left + m_tPlotRect.Width - sg2.Width
                         sngYs = m_tPlotRect.Top + m_tPlotRect.Height + sg2.Height * 1.3
                         'ダミー描画
-                        Gr.DrawString(cLabel.sText, _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngXs, _
-                                           sngYs)
+                        Using cBrush As New SolidBrush(cLabel.tColor)
+                            Gr.DrawString(cLabel.sText, _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngXs, _
+                                               sngYs)
+                        End Using
                 End Select
             Next
         End If
@@ -1589,12 +1615,14 @@ L0:
                 '縦書き
                 Dim cFormat As New StringFormat
                 cFormat.FormatFlags = StringFormatFlags.DirectionVertical
-                Gr.DrawString(cLabel.sText, _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngX + cLabel.sngPixelMoveX, _
-                                           sngY + cLabel.sngPixelMoveY, _
-                                           cFormat)
+                Using cBrush As New SolidBrush(cLabel.tColor)
+                    Gr.DrawString(cLabel.sText, _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngX + cLabel.sngPixelMoveX, _
+                                               sngY + cLabel.sngPixelMoveY, _
+                                               cFormat)
+                End Using
             Else
 
                 SetPos(Gr.MeasureString(cLabel.sText, cLabel.cFont), _
@@ -1602,11 +1630,13 @@ L0:
                        cLabel.nPosNum, _
                        sngX, _
                        sngY)
-                Gr.DrawString(cLabel.sText, _
-                                           cLabel.cFont, _
-                                           New SolidBrush(cLabel.tColor), _
-                                           sngX + cLabel.sngPixelMoveX, _
-                                           sngY + cLabel.sngPixelMoveY)
+                Using cBrush As New SolidBrush(cLabel.tColor)
+                    Gr.DrawString(cLabel.sText, _
+                                               cLabel.cFont, _
+                                               cBrush, _
+                                               sngX + cLabel.sngPixelMoveX, _
+                                               sngY + cLabel.sngPixelMoveY)
+                End Using
 
             End If
         Else
