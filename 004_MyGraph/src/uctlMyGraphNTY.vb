@@ -112,6 +112,10 @@ Public Class uctlMyGraphNTY
 
             If m_cChartArray.Length Then
                 For i As Integer = 0 To m_cChartArray.Length - 1
+                    If Not m_cChartArray(i) Is Nothing AndAlso Not m_cChartArray(i).imgScrollMoni Is Nothing Then
+                        m_cChartArray(i).imgScrollMoni.Dispose()
+                        m_cChartArray(i).imgScrollMoni = Nothing
+                    End If
                     m_cChartArray(i) = Nothing
                 Next
             End If
@@ -129,7 +133,9 @@ Public Class uctlMyGraphNTY
         End Set
     End Property
     Public Sub SetChartRect() '+++2010/11/17 追加
-        SetChartRect(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            SetChartRect(Gr)
+        End Using
     End Sub
     ''' <summary>
     ''' Needs labels keyed "MEMORI" and "XLABEL" in m_cLabels, since every measure below uses their
@@ -534,8 +540,8 @@ Public Class uctlMyGraphNTY
         End If
     End Sub
     ''' <summary>
-    ''' m_blnPaint is cleared only by the Paint handler, so this relies on Update delivering a
-    ''' synchronous paint.
+    ''' m_blnPaint is cleared by the Paint handler, and again after Update in case no paint was
+    ''' delivered.
     ''' </summary>
     Private Sub pictGraph_ResizeSub()
         m_blnPaint = True
@@ -546,6 +552,7 @@ Public Class uctlMyGraphNTY
         End If
         pictGraph.Invalidate()
         pictGraph.Update()
+        m_blnPaint = False
     End Sub
 
 
@@ -556,10 +563,14 @@ Public Class uctlMyGraphNTY
     Public Sub Setting()
         blnSetting = True
         SetGraphRect(pictGraph.ClientRectangle)
-        SetChartRect(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            SetChartRect(Gr)
+        End Using
         ' Type 8 clears the bitmap and redraws every chart from scratch.
         nDrawType = 8
-        Draw(pictGraph.CreateGraphics())
+        Using Gr As Graphics = pictGraph.CreateGraphics()
+            Draw(Gr)
+        End Using
     End Sub
     Public Event evtSetMoniDataEnd(ByVal sender As Object)
     ''' <summary>
@@ -587,6 +598,7 @@ Public Class uctlMyGraphNTY
         Gr = pictGraph.CreateGraphics
         ' Charts draw into the shared base bitmap; this copy is what makes the update visible.
         Gr.DrawImage(m_imgBase, 0, 0)
+        Gr.Dispose()
 
         m_blnDrawLine = False
         ' The end event is raised only after the screen has been updated.
@@ -606,7 +618,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineData()
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
 
@@ -628,7 +642,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataMass()
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
 
@@ -649,7 +665,9 @@ Public Class uctlMyGraphNTY
         ' iChart is a 0-based chart index; iLine is passed to that chart unchanged.
         m_cChartArray(iChart).SetLineDataAll_NLine(iLine)
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
 
@@ -666,7 +684,9 @@ Public Class uctlMyGraphNTY
 
         m_cChartArray(iChart).SetLineDataAll()
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
 
@@ -687,7 +707,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataAll()
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
 
@@ -724,7 +746,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(12)
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
         ' A resize that arrived while drawing is applied now, on the UI thread.
@@ -749,7 +773,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(10)
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
         If m_blnResize_Waiting Then
@@ -773,7 +799,9 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(11)
         Next
 
-        pictGraph.CreateGraphics.DrawImage(m_imgBase, 0, 0)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
+        End Using
 
         m_blnDrawLine = False
         If m_blnResize_Waiting Then
@@ -888,7 +916,9 @@ Public Class uctlMyGraphNTY
     End Sub
     Public Sub PrResetRect()
         SetGraphRect(pictGraph.ClientRectangle)
-        SetChartRect(pictGraph.CreateGraphics)
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            SetChartRect(Gr)
+        End Using
 
         Dim cChart As clsChartTY
         For Each cChart In m_cChartArray
