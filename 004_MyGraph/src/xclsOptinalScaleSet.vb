@@ -12,15 +12,15 @@ Public Class xclsOptinalScaleSet
 #End Region
 
     ''' <summary>
-    ''' Max is the smallest k*10^i (k 2 to 10, i -5 to 5) above sngMaxValue; 37 gives 40 with step
+    ''' Max is the smallest k*10^i (k 2 to 10, i -5 up to the Single range) above sngMaxValue; 37 gives 40 with step
     ''' 5, and exactly 40 gives 50.
     ''' </summary>
     Public Sub GetMaxDiv(sngMaxValue As Single, ByRef sngMax As Single, ByRef sngStep As Single)
         Const clngMIN As Integer = -5
         Dim i As Integer
         Dim sngValue As Single
-        ' From 1e6 up no branch fires: sngMax keeps the caller's value and sngStep ends as 1e5.
-        For i = clngMIN To clngMIN + 10
+        ' Exponents run up to the largest power of ten a Single can hold.
+        For i = clngMIN To CInt(Math.Floor(Math.Log10(Single.MaxValue)))
             sngStep = CSng(10 ^ i)
             sngValue = sngMaxValue
             If sngValue < 2 * sngStep Then
