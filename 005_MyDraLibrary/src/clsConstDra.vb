@@ -290,6 +290,7 @@ Public Class clsConstDra
          Case GetRangeString(eRange.n1000) : GetRangeNumber = eRange.n1000
          Case GetRangeString(eRange.n2000) : GetRangeNumber = eRange.n2000
          Case GetRangeString(eRange.n5000) : GetRangeNumber = eRange.n5000
+         Case Else : GetRangeNumber = eRange.nEmpty
       End Select
    End Function
 
@@ -455,6 +456,7 @@ Public Class clsConstDra
          Case eAve.n256 : GetAveParam = 8
          Case eAve.n512 : GetAveParam = 9
          Case eAve.n1024 : GetAveParam = 10
+         Case Else : GetAveParam = eAve.nEmpty
       End Select
    End Function
 
@@ -687,6 +689,7 @@ Public Class clsConstDra
       Select Case s
          Case GetClockKindString(eClockKind.nInternal) : GetClockKindNumber = eClockKind.nInternal
          Case GetClockKindString(eClockKind.nExternal) : GetClockKindNumber = eClockKind.nExternal
+         Case Else : GetClockKindNumber = eClockKind.nEmpty
       End Select
    End Function
 
