@@ -77,7 +77,7 @@ Public Class clsDra107Ctrl
     End Sub
 
     Public Overrides Sub SetCond(ByVal c As clsGpibContecCond)
-        c.sInstrumentName = "DRA-101"
+        c.sInstrumentName = "DRA-107"
 
         '古い通信オブジェクトをCloseする
         m_cIF = Nothing
