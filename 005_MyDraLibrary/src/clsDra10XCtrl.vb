@@ -62,6 +62,10 @@ Public Class clsDra10XCtrl
         c.blnServiceRequest = True
 
         '古い通信オブジェクトをCloseする
+        Dim cOldNi As clsDra_GPIB_NI = TryCast(m_cIF, clsDra_GPIB_NI)
+        If cOldNi IsNot Nothing Then
+            RemoveHandler cOldNi.evtServiceRequest, AddressOf ServiceRequest
+        End If
         m_cIF = Nothing
 
         '通信オブジェクトを作成する
