@@ -293,6 +293,7 @@ Partial Public Class clsDra162BCtrl
         m_cSetArrayMultiple = New clsSetArrayMultiple(2)
 
         m_blnCancel_ForFDT = False
+        m_sError_FDT_DataStart = String.Empty
         m_blnSendHLT_ForFDT_Stop = False
         m_blnSendCLK_ForFDT_Stop = False
 
@@ -318,8 +319,8 @@ Partial Public Class clsDra162BCtrl
             If nCount > 0 Then
                 If m_blnCancel_ForFDT = False Then
                     Call m_cSetArrayMultiple.SetArrayLength(bytRecv, nCount, bytSize)
-                    SwapByteArray(bytRecv)
-                    Call m_cDraBuf.SetData(bytRecv)
+                    SwapByteArray(bytSize)
+                    Call m_cDraBuf.SetData(bytSize)
                 Else
                     ' HLT and CLK 1 are sent at most once each per recording. Setting blnCancel
                     ' stops further async reads.
@@ -335,18 +336,20 @@ Partial Public Class clsDra162BCtrl
                 End If
             Else
                 RemoveHandler CType(m_cIF, MyIfCtrl.clsSocketCtrl).evtOnAsyncReadComplete, AddressOf FDT_Data
+                m_cSetArrayMultiple = Nothing
                 RaiseEvent evtFDT_DataEnd(Me)
             End If
         Catch ex As Exception
+            m_sError_FDT_DataStart = ex.Message
+            m_blnCancel_ForFDT = True
         End Try
     End Sub
     Public Overrides Sub FDT_DataStop()
         m_blnCancel_ForFDT = True
         Call m_cIF.SendCommand("HLT")
         Call m_cIF.SendCommand("CLK 1")
-        ' Once m_blnCancel_ForFDT is set, FDT_Data no longer uses m_cSetArrayMultiple, so it is
-        ' released here.
-        m_cSetArrayMultiple = Nothing
+        ' A callback already running may still use m_cSetArrayMultiple, so FDT_Data releases it
+        ' when the async read ends.
     End Sub
     '_e
 
@@ -445,8 +448,8 @@ Partial Public Class clsDra162BCtrl
                 End If
 
                 Dim nHead As Short
-                nHead = BitConverter.ToInt16(bytTimeMonitor, nOffset + 0)
-                iDataNo = BitConverter.ToInt16(bytTimeMonitor, nOffset + 2)
+                nHead = BitConverter.ToInt16(bytTimeMonitor, 0)
+                iDataNo = BitConverter.ToInt16(bytTimeMonitor, 2)
 
 
                 Dim nIndex As Integer = 1
@@ -454,7 +457,7 @@ Partial Public Class clsDra162BCtrl
                     ' iData is indexed by channel number minus 1, so it must be at least as long
                     ' as the highest nCh.
                     If c.nOnOff = 1 Then
-                        iData(c.nCh - 1) = BitConverter.ToInt16(bytTimeMonitor, nOffset + 2 + nIndex * 2)
+                        iData(c.nCh - 1) = BitConverter.ToInt16(bytTimeMonitor, 2 + nIndex * 2)
                         nIndex += 1
                     Else
                         iData(c.nCh - 1) = Short.MaxValue
@@ -463,6 +466,7 @@ Partial Public Class clsDra162BCtrl
 
                 Return 0
             End If
+            Return -1
 
         Catch ex As Exception
             Throw New Exception("FDT_GET_MONI_ERROR")
