@@ -12,6 +12,7 @@ Public Class clsDraBuf
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not m_blnDisposed Then
             m_blnDisposed = True
+            ResetBuf()
             GC.SuppressFinalize(Me)
         End If
     End Sub
