@@ -9,7 +9,7 @@ Public Class clsDraCond
     ''' settings.
     ''' </summary>
     Private m_nIfType As Integer = 5
-    Private m_cIfCond As New MyIfCtrl.clsIfCond
+    Private m_cIfCond As MyIfCtrl.clsIfCond = New MyIfCtrl.clsSocketCond
     Private m_cInfoCond As clsDraInfoCond
     Private m_cCommonCond As clsDraCommonCond
     Private m_cDraChConds As clsDraChCondCollection
