@@ -36,8 +36,8 @@ Public Class clsDraCondCollection
 #Region "結合メソッド"
     ''' <summary>
     ''' Builds units under keys 1 to nNumOfDra, stored as "01", "02" and so on. A zero or negative
-    ''' nNumOfDra leaves the list empty. Every unit gets the same sDraType, nNumOfDra and
-    ''' nNumOfCh_PerDra.
+    ''' nNumOfDra leaves the list empty. Every unit gets the same sDraType and nNumOfCh_PerDra,
+    ''' and its own position as the unit number.
     ''' </summary>
     Public Sub New(ByVal sDraType As String, ByVal nNumOfDra As Integer, ByVal nNumOfCh_PerDra As Integer, ByVal nIfType As Integer)
         Dim nLoop As Integer
@@ -47,7 +47,7 @@ Public Class clsDraCondCollection
         m_sList = New SortedList
 
         For nLoop = 1 To nNumOfDra
-            c = New clsDraCond(sDraType, nNumOfDra, nNumOfCh_PerDra)
+            c = New clsDraCond(sDraType, nLoop, nNumOfCh_PerDra)
             'IF制御の設定
             Select Case nIfType
                 Case 1 'GPIB
@@ -323,8 +323,8 @@ Public Class clsDraCondCollection
     'データ取込に使用するチャンネルを調べる
     Public Function GetDataTrgOnOff() As Integer
 
-        ' Exit For leaves only the inner loop, so the outer loop keeps going. The result is the
-        ' first qualifying channel of the last unit that has one, or -1 when no switched-on
+        ' The outer loop stops once a match is found. The result is the first qualifying
+        ' channel in unit order, or -1 when no switched-on
         ' channel has data trigger on.
         Dim c As clsDraCond
         Dim ch As clsDraChCond
@@ -336,6 +336,9 @@ Public Class clsDraCondCollection
                     Exit For
                 End If
             Next
+            If nRet <> -1 Then
+                Exit For
+            End If
         Next
         GetDataTrgOnOff = nRet
 
