@@ -871,7 +871,7 @@ Public Class clsDraCtrl
         Dim dTTM As Date = DateTime.MaxValue
         Try
             m_cThreadLock.Lock()
-            m_cIF.SendCommand("FLN 1")
+            m_cIF.SendCommand("FLN " + nDraMemoryFileNo.ToString())
             m_cIF.ReadAscii()
             dTTM = GetTTM_Sub()
         Catch
@@ -887,9 +887,9 @@ Public Class clsDraCtrl
         AnyCommand("TTM 0")
         ' Apostrophes are removed so the reply matches the exact format below.
         m_sRet(0) = m_sRet(0).Replace("'", "") '2010/12/08 日付パースエラー(VS2008のバグ?)
-        ' "20" turns the reply's two-digit year into four digits. Nothing as provider means the
-        ' current culture, whose separators stand in for / and :.
-        Return Date.ParseExact("20" + m_sRet(0), "yyyy/MM/dd HH:mm:ss", Nothing)
+        ' "20" turns the reply's two-digit year into four digits. The invariant culture as
+        ' provider keeps / and : as they are.
+        Return Date.ParseExact("20" + m_sRet(0), "yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function GetFLN() As Integer
@@ -1048,20 +1048,21 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(通常)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 0) Then
-                nARY(c.nCh - 1) = c.nDTrgLevelDra + 1
+                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
             End If
         Next
 
         '実際のデータ設定処理
         Dim ii As Integer
-        ' Level n is stored as n+1 so that 0 stays free for channels that take no value; the loop
-        ' therefore matches ii+1 and sends ii. Each of the 65536 values costs one call, but only
+        ' Level n is stored as n+1 when not negative and as n when negative, so that 0 stays free
+        ' for channels that take no value; the first loop matches ii+1, the second ii, and both
+        ' send ii. Each of the 65536 values costs one call, but only
         ' values held by some channel send anything.
         For ii = 0 To 32767
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString())
+            SetChAndAny(nARY, ii, "TGL " & ii.ToString())
         Next
 
         '----------------------アンド----------------------
@@ -1069,7 +1070,7 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(アンド)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 1) Then
-                nARY(c.nCh - 1) = c.nDTrgLevelDra + 1
+                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
             End If
         Next
 
@@ -1078,7 +1079,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "U")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "U")
+            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "U")
         Next
 
         '----------------------オア----------------------
@@ -1086,7 +1087,7 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(オア)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 2) Then
-                nARY(c.nCh - 1) = c.nDTrgLevelDra + 1
+                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
             End If
         Next
 
@@ -1095,7 +1096,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString() & "L")
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "TGL " & (ii - 1).ToString() & "L")
+            SetChAndAny(nARY, ii, "TGL " & ii.ToString() & "L")
         Next
     End Sub
 
@@ -1114,7 +1115,8 @@ Public Class clsDraCtrl
             Dim sngPercent As Single = nConsecutiveTriggerLevelPersent / 100
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 0) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent) + 1
+                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
+                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
                 End If
             Next
 
@@ -1126,7 +1128,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString())
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString())
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString())
             Next
 
             '----------------------アンド----------------------
@@ -1134,7 +1136,8 @@ Public Class clsDraCtrl
             '取り込みON, D.T,トリガレベルを格納
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 1) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent) + 1
+                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
+                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
                 End If
             Next
 
@@ -1143,7 +1146,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "U")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "U")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "U")
             Next
 
             '----------------------オア----------------------
@@ -1151,7 +1154,8 @@ Public Class clsDraCtrl
             '取り込みON, D.T,トリガレベルを格納
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 2) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent) + 1
+                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
+                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
                 End If
             Next
 
@@ -1160,7 +1164,7 @@ Public Class clsDraCtrl
                 SetChAndAny_ReturnOneEnd(nEXL, ii + 1, "EXL " & ii.ToString() & "L")
             Next
             For ii = -32768 To -1
-                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & (ii - 1).ToString() & "L")
+                SetChAndAny_ReturnOneEnd(nEXL, ii, "EXL " & ii.ToString() & "L")
             Next
         End If
 
@@ -1251,7 +1255,7 @@ Public Class clsDraCtrl
         '取り込みON, アッパーONのch,アッパーレベルを格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nUpperOnOff = 1)) Then
-                nARY(c.nCh - 1) = c.nUpperLevelDra + 1
+                nARY(c.nCh - 1) = If(c.nUpperLevelDra >= 0, c.nUpperLevelDra + 1, c.nUpperLevelDra)
             End If
         Next
 
@@ -1261,7 +1265,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "UPP " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "UPP " & (ii - 1).ToString())
+            SetChAndAny(nARY, ii, "UPP " & ii.ToString())
         Next
     End Sub
 
@@ -1290,7 +1294,7 @@ Public Class clsDraCtrl
         '取り込みON, ロワーONのch,ロワーレベルを格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nLowerOnOff = 1)) Then
-                nARY(c.nCh - 1) = c.nLowerLevelDra + 1
+                nARY(c.nCh - 1) = If(c.nLowerLevelDra >= 0, c.nLowerLevelDra + 1, c.nLowerLevelDra)
             End If
         Next
 
@@ -1300,7 +1304,7 @@ Public Class clsDraCtrl
             SetChAndAny(nARY, ii + 1, "LOW " & ii.ToString())
         Next
         For ii = -32768 To -1
-            SetChAndAny(nARY, ii, "LOW " & (ii - 1).ToString())
+            SetChAndAny(nARY, ii, "LOW " & ii.ToString())
         Next
     End Sub
 
