@@ -188,6 +188,12 @@ Public Class clsDraFileData
             Try
                 m_cFs_Source(nN) = New System.IO.FileStream(fi.FullName, FileMode.Open, FileAccess.Read)
             Catch ex As Exception
+                For ii = 0 To nN - 1
+                    m_cFs_Source(ii).Close()
+                    m_cBr_Source(ii).Close()
+                    m_cFs_Source(ii) = Nothing
+                    m_cBr_Source(ii) = Nothing
+                Next
                 Throw
 
             End Try
@@ -205,7 +211,7 @@ Public Class clsDraFileData
 
 
         'Open destination file
-        sF = sF.Substring(0, sF.LastIndexOf("."c)) & m_sExtnData
+        sF = System.IO.Path.ChangeExtension(sF, m_sExtnData)
         Try
             m_cFs_Dest = New System.IO.FileStream(sF, FileMode.Create, FileAccess.Write)
         Catch ex As Exception
@@ -426,7 +432,7 @@ Public Class clsDraFileData
         Dim nNumOfSamp As Integer
         Dim yy() As Byte
 
-        Dim nSumSizeOfFs_Source As Integer
+        Dim nSumSizeOfFs_Source As Long
 
         ReDim nSizeOfReadByte(sF_Source.Length - 1)
         ReDim nSizeOfFs_Source(sF_Source.Length - 1)
@@ -445,6 +451,12 @@ Public Class clsDraFileData
             Try
                 m_cFs_Source(ii) = New System.IO.FileStream(sF_Source(ii), FileMode.Open, FileAccess.Read)
             Catch ex As Exception
+                For nn = 0 To ii - 1
+                    m_cFs_Source(nn).Close()
+                    m_cBr_Source(nn).Close()
+                    m_cFs_Source(nn) = Nothing
+                    m_cBr_Source(nn) = Nothing
+                Next
                 Throw
 
             End Try
@@ -492,7 +504,7 @@ Public Class clsDraFileData
         'Size
         nSumSizeOfFs_Source = 0
         For ii = 0 To sF_Source.Length - 1
-            nSumSizeOfFs_Source += CInt(m_cFs_Source(ii).Length)
+            nSumSizeOfFs_Source += m_cFs_Source(ii).Length
         Next
 
         'Num of Sample
@@ -516,7 +528,7 @@ Public Class clsDraFileData
 
         Try
             '------
-            Do While True
+            Do While nCurrentCount < nNumOfSamp
 
                 ' Each output frame is one frame of every source, placed side by side in sF_Source
                 ' order.
