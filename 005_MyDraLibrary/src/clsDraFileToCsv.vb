@@ -105,6 +105,9 @@ Public Class clsDraFileToCsv : Implements IDisposable
             cFs_SourceDat = Nothing
             Throw
         End Try
+        Dim cChConds As New clsDraChCondCollection
+        Dim cSw_Dest As IO.StreamWriter = Nothing  '書き込み先
+        Try
 
         '********************************************
         'DRAファイルの場合 RAWファイルヘッダーの読み込み
@@ -137,7 +140,6 @@ Public Class clsDraFileToCsv : Implements IDisposable
         ' Gives the total row count before writing starts, so progress can be scaled per row.
         RaiseEvent evtSetCount(Me, nCountData)
 
-        Dim cChConds As New clsDraChCondCollection
         cDraCondCollection.GetValidDraChConds(cChConds)
 
         '(ゾーンで分割) 
@@ -149,7 +151,6 @@ Public Class clsDraFileToCsv : Implements IDisposable
         Else
             sMonitorToCH_DPoint = m_cConst.GetDPointStringForMoni(m_cConst.GetDPoint(cCommonCond.GetSampleClockSec))
         End If
-        Dim cSw_Dest As IO.StreamWriter = Nothing  '書き込み先
         '======================================================''===================================
         '周波数に対して分割 ただし書き確認関連は一切なし。（確認などはすべてポップアップなので）
         '分割して書き込み（お絵かきを鑑みる）  当然書き込み先もループ
@@ -161,7 +162,6 @@ Public Class clsDraFileToCsv : Implements IDisposable
         Dim sHeader As String = GetCsvString_Header(cInfoCond, cCommonCond, cChConds)
 
         '65000v 行を超える場合に 書き込み先を変更（１ファイル　６５０００行/v<--１分割数の行数は今後変更するかも）
-        Try
             ' Data rows per file, not counting header rows. For example, 130,001 rows give 2 files
             ' with remainder 1, so 3 files. Zero rows give no files at all.
             Dim nDivNum As Integer = System.Math.DivRem(nCountData, nDiviedCount, nNumOfDiviedIndexFL)  '余りがあるときは分割数＋１
@@ -199,11 +199,14 @@ Public Class clsDraFileToCsv : Implements IDisposable
                 WriteData(cSw_Dest, cCommonCond, cChConds, cBr_SourceDat, nIndexF, nIndexL, sMonitorToCH_DPoint)
                 cSw_Dest.Flush()
                 cSw_Dest.Close()
+                cSw_Dest = Nothing
             Next
 
         Catch ex As Exception
-            cSw_Dest.Flush()  '漏れがないように
-            cSw_Dest.Close()
+            If cSw_Dest IsNot Nothing Then
+                cSw_Dest.Flush()  '漏れがないように
+                cSw_Dest.Close()
+            End If
             Throw   '抜けた場合キャンセルされたということ？
         Finally
             cChConds = Nothing
