@@ -78,7 +78,7 @@ Public Class clsDraTrgLevelSet
 
         Dim nRet As Integer
         If Math.Abs(sngTrgLevelPhysic) > m_nUpperLimit Then
-            nRet = m_nUpperLimit
+            nRet = m_nUpperLimit * Math.Sign(sngTrgLevelPhysic)
         Else
             nRet = CInt(sngTrgLevelPhysic)
             ' A level that rounds to zero is forced to 1 with the input's sign, so 0.0004 at the
@@ -105,7 +105,7 @@ Public Class clsDraTrgLevelSet
 
         Dim nRet As Integer
         If Math.Abs(sngTrgLevelPhysic) > m_nUpperLimit Then
-            nRet = m_nUpperLimit
+            nRet = m_nUpperLimit * Math.Sign(sngTrgLevelPhysic)
         Else
             nRet = CInt(sngTrgLevelPhysic)
         End If
