@@ -82,7 +82,7 @@ Public Class clsSetArray
         If m_blnCheckAsyncData_AtTop = False Then
             m_blnCheckAsyncData_AtTop = True
             nStartIndex = -1
-            For nIndex = 0 To bytData.Length - 1 Step 2
+            For nIndex = 0 To bytData.Length - 2 Step 2
                 If BitConverter.ToInt16(bytData, nIndex) = -32768 Then
                     nStartIndex = nIndex
                     Exit For
@@ -96,6 +96,7 @@ Public Class clsSetArray
                     ' Array.Copy handles the overlapping source and target within one array.
                     Array.Copy(bytData, nStartIndex, bytData, 0, nSize - nStartIndex)
                     Array.Resize(bytData, nSize - nStartIndex)
+                    nIyoSize = nSize - nStartIndex
                 End If
             Else
                 nIyoSize = 0
