@@ -40,10 +40,13 @@ Public Class clsUtility
         ' IndexOf finds a terminator, so Substring keeps only the text before the first NUL.
         szNullStr = Convert.ToChar(0).ToString
         Dim hDC As Integer
-        hDC = ctrlGetHDC.CreateGraphics().GetHdc().ToInt32()
+        Dim ctrlGr As System.Drawing.Graphics = ctrlGetHDC.CreateGraphics()
+        hDC = ctrlGr.GetHdc().ToInt32()
         s = s & szNullStr
         ' The return value is ignored. The result is read back from s.
         PathCompactPath(hDC, s, nWidth)
+        ctrlGr.ReleaseHdc()
+        ctrlGr.Dispose()
         'NULLより前を取り出して返す
         sBuf = s.Substring(0, s.IndexOf(szNullStr))
 
