@@ -105,6 +105,8 @@ Public Class clsEditCopyPaste
         If s.LastIndexOf(m_sCR) = -1 Then
             s += m_sCRLF
             m_blnMonoRowCopy = True
+        ElseIf Not (s.EndsWith(m_sCR) OrElse s.EndsWith(m_sLF)) Then
+            s += m_sCRLF
         End If
 
         Return s
@@ -145,7 +147,13 @@ Public Class clsEditCopyPaste
     End Sub
     Private Delegate Sub m_Paste_Delegate()
     Protected Sub FuncClipBoardPaste()
-        m_sClip = CType(Clipboard.GetDataObject.GetData(DataFormats.Text), String)
+        Dim oData As IDataObject = Clipboard.GetDataObject()
+        m_sClip = If(oData Is Nothing, Nothing, CType(oData.GetData(DataFormats.Text), String))
+        If m_sClip Is Nothing Then
+            m_sClip = String.Empty
+            m_blnMonoRowCopy = False
+            Return
+        End If
         m_sClip = GetTextForTextBoxInsideCopy(m_sClip)
     End Sub
     '------------------------------------------------------------------------------------------------------------------------------
