@@ -20,6 +20,7 @@ Public Class clsImageCutBuf
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not m_blnDisposed Then
             m_tRect = Nothing
+            If Not (m_cBufImage Is Nothing) Then m_cBufImage.Dispose()
             m_cBufImage = Nothing
             m_blnDisposed = True
             GC.SuppressFinalize(Me)
@@ -73,6 +74,7 @@ Public Class clsImageCutBuf
     Private Sub SetImageSize()
 
         If Not (m_cBufImage Is Nothing) Then
+            m_cBufImage.Dispose()
             m_cBufImage = Nothing
         End If
         m_cBufImage = New Bitmap(m_tRect.Size.Width, m_tRect.Size.Height)
