@@ -36,7 +36,18 @@ Public Class uctlMyGridWithCheckBox
     Public Sub SetColumnCond_CheckBox(ByVal nCount As Integer)
         ' Call this with the column count before adding boxes. ReDim without Preserve clears every
         ' existing entry.
+        For i As Integer = 0 To ckb.Length - 1
+            RemoveCheckBox(i)
+        Next
         ReDim ckb(nCount - 1)
+    End Sub
+
+    Private Sub RemoveCheckBox(ByVal nCol As Integer)
+        If ckb(nCol) Is Nothing Then Return
+        RemoveHandler ckb(nCol).CheckedChanged, AddressOf Me.ckb_CheckedChanged
+        pictDataFixed.Controls.Remove(ckb(nCol))
+        ckb(nCol).Dispose()
+        ckb(nCol) = Nothing
     End Sub
 
     ''' <summary>
@@ -52,6 +63,7 @@ Public Class uctlMyGridWithCheckBox
             .tCheckBoxPoint = New Point(nX, nY)
         End With
 
+        RemoveCheckBox(nCol)
         ckb(nCol) = New CheckBox
 
         pictDataFixed.SuspendLayout()
@@ -101,9 +113,13 @@ Public Class uctlMyGridWithCheckBox
             '==============================================
 
             tSize = pictDataFixed.ClientSize
+            If tSize.Width <= 0 OrElse tSize.Height <= 0 Then
+                Exit Sub
+            End If
             ' The bitmap is rebuilt only when the client size changes.
             If m_imgDataFixed.Width <> tSize.Width OrElse m_imgDataFixed.Height <> tSize.Height Then
                 '大きさを設定しなおす
+                m_imgDataFixed.Dispose()
                 m_imgDataFixed = Nothing
                 m_imgDataFixed = New Bitmap(tSize.Width, tSize.Height)
             End If
@@ -152,6 +168,7 @@ Public Class uctlMyGridWithCheckBox
             End With
 
             nIndex = m_nVisibleTopColNum
+            Dim nLastDrawn As Integer = nIndex - 1
 
             Do While True
                 If rectI.X > pictDataFixed.ClientSize.Width Then
@@ -170,6 +187,7 @@ Public Class uctlMyGridWithCheckBox
                 End With
 
                 SetImage_DataFixedSub(gr, nIndex, 1, rectI)
+                nLastDrawn = nIndex
 
                 With rectI
                     .X = .X + .Width
@@ -190,6 +208,11 @@ Public Class uctlMyGridWithCheckBox
                 nIndex += 1      '次の列
 
             Loop
+
+            ' Boxes of columns that were not drawn are hidden.
+            For i = 0 To ckb.Length - 1
+                If ckb(i) IsNot Nothing AndAlso (i < m_nVisibleTopColNum OrElse i > nLastDrawn) Then ckb(i).Visible = False
+            Next
 
             '表示列を退避
             m_nVisibleEndColNum = nIndex
