@@ -71,6 +71,7 @@ Public Class uctlMyGridWithRowOption
 
             If m_imgHeader(nIndex).Width <> tSize.Width OrElse m_imgHeader(nIndex).Height <> tSize.Height Then
                 '大きさを設定しなおす
+                m_imgHeader(nIndex).Dispose()
                 m_imgHeader(nIndex) = Nothing
                 m_imgHeader(nIndex) = New Bitmap(tSize.Width, tSize.Height)
             End If
@@ -167,7 +168,9 @@ Public Class uctlMyGridWithRowOption
 
         With gr
             '背景
-            .FillRectangle(New SolidBrush(m_tDataFixedBackColor), rectI)
+            Using brBack As New SolidBrush(m_tDataFixedBackColor)
+                .FillRectangle(brBack, rectI)
+            End Using
 
             Dim x1 As Integer = rectI.X
             Dim x2 As Integer = rectI.X + rectI.Width - 1
@@ -229,7 +232,9 @@ Public Class uctlMyGridWithRowOption
                 sText = rcI.s2ndText     '実際の文字列
         End Select
 
-        gr.DrawString(sText, Font, New SolidBrush(m_tDataFixedForeColor), rectF, sFormat)
+        Using brFore As New SolidBrush(m_tDataFixedForeColor)
+            gr.DrawString(sText, Font, brFore, rectF, sFormat)
+        End Using
 
         'ワークエリアのクリア
         rectF = Nothing
