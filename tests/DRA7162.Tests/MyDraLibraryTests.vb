@@ -140,6 +140,37 @@ Public Class MyDraLibraryTests
     End Sub
 
     <Fact>
+    Public Sub TriggerAndAlarmLevelMinusOneGoesOut()
+        m_dicAnswer("MDT") = Function(ch) "0"
+        Dim cond As New clsDraCond("DRA-162B", 1, 16)
+        cond.cCommonCond.nOnOffMemoryPartitionTrigger = 1
+        cond.cCommonCond.nContinuousTriggerLevelPercent = 100
+        cond.cDraChConds(1).nDTrgOnOff = 1 : cond.cDraChConds(1).sngDTrgLevel = -1
+        cond.cDraChConds(1).nUpperOnOff = 1 : cond.cDraChConds(1).sngUpperLevel = -1
+        cond.cDraChConds(1).nLowerOnOff = 1 : cond.cDraChConds(1).sngLowerLevel = -1
+        cond.cDraChConds.SetOnOffArrayAll()
+        Dim sent = Run(Sub(c) c.SetBalance(cond, False))
+        AssertInOrder(sent, "TGL -1", "EXL -1", "UPP -1", "LOW -1")
+    End Sub
+
+    <Fact>
+    Public Sub TriggerTimeIsReadForTheAskedFileInAnyCulture()
+        m_dicAnswer("TTM 0") = Function(ch) "10/12/08 12:34:56"
+        Dim d As Date
+        Dim sent = Run(Sub(c)
+                           Dim ci = Threading.Thread.CurrentThread.CurrentCulture
+                           Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                           Try
+                               d = c.GetTTM(2)
+                           Finally
+                               Threading.Thread.CurrentThread.CurrentCulture = ci
+                           End Try
+                       End Sub)
+        AssertInOrder(sent, "FLN 2", "TTM 0")
+        Assert.Equal(New Date(2010, 12, 8, 12, 34, 56), d)
+    End Sub
+
+    <Fact>
     Public Sub SetCheckSendsChkAndStoresEachChannelsAnswer()
         m_dicAnswer("CHK 0") = Function(ch) "OK"
         m_dicAnswer("CHK 2") = Function(ch) (ch * 10).ToString()
@@ -247,6 +278,9 @@ Public Class MyDraLibraryTests
         lvl = 100.0F
         Assert.Equal(32767, trg.GetDraTrgLevelSet(lvl, 0, 0.001F, 0.0F, 2))
         Assert.Equal(32.767, lvl, 3)
+        lvl = -100.0F
+        Assert.Equal(-32767, trg.GetDraTrgLevelSet(lvl, 0, 0.001F, 0.0F, 2))
+        Assert.Equal(-32.767, lvl, 3)
 
         Dim upp As New clsDraUpperLevelSet
         lvl = 1.5F

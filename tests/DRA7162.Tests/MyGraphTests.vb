@@ -192,6 +192,17 @@ Public Class MyGraphTests
     End Sub
 
     <Fact>
+    Public Sub DrawingGoesOnAfterTheGraphWasShrunkToNothing()
+        Dim u As uctlMyGraphNTY = NewGraph(New Single() {0, 10}, New Single() {0, 10})
+        u.Setting()
+        u.SetLineDataAll()
+        u.Size = New Size(0, 0)
+        u.Size = New Size(600, 400)
+        Assert.True(Task.Run(Sub() u.SetLineDataAll()).Wait(5000), "drawing waits for a paint that never comes")
+        Assert.True(IsAt(Shot(u), u, 5, 5, Color.Red))
+    End Sub
+
+    <Fact>
     Public Sub PrintGraphDrawsTheLineOnThePage()
         ' As clsPrintTestDataSub prints a test data graph.
         NewGraph(New Single() {0, 10}, New Single() {5, 5})

@@ -180,6 +180,10 @@ Public Class MyGridTests
             g.SetSelected(2, 1, 2, 1)
             cEdit.Paste(g)
             Assert.Equal({"a", "b", "c", "d"}, {g.GetText(2, 1), g.GetText(2, 2), g.GetText(3, 1), g.GetText(3, 2)})
+            ' An empty clipboard pastes nothing.
+            Clipboard.Clear()
+            cEdit.Paste(g)
+            Assert.Equal("a", g.GetText(2, 1))
         End Using
     End Sub
 
