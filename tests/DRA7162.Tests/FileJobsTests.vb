@@ -157,6 +157,40 @@ Public Class FileJobsTests
     End Sub
 
     <Fact>
+    Public Sub FileConvWarnsWhenTheCsvCannotBeWritten()
+        Dim sDir As String = NewDir()
+        Dim lstBox As New List(Of String)
+        Try
+            WriteRecording(sDir, New Short() {100}, New Short() {7})
+            Dim cPer As New clsEnvironPersonal()
+            cPer.SetInit(sDir)
+            cPer.sPath_FileConvDat = sDir : cPer.sPath_FileConvCsv = Path.Combine(sDir, "csv")
+            Directory.CreateDirectory(cPer.sPath_FileConvCsv)
+            Dim f As New frmFileConv With {.cEnvironPersonal = cPer, .cExtns = New clsExtns(), .sAppExeName = "DRA7162", .cSetCond = New clsSetCond()}
+            f.Show()
+            Directory.Delete(cPer.sPath_FileConvCsv)
+            Using tBox As New Timer With {.Interval = 200}
+                AddHandler tBox.Tick, Sub()
+                                          For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.GetType().Name = "MessageBoxForm").ToArray()
+                                              lstBox.Add(o.Text) : o.Close()
+                                          Next
+                                      End Sub
+                tBox.Start()
+                f.lvSource.Items(0).Checked = True
+                f.btnConv.PerformClick()
+                Dim tEnd As Date = Date.Now.AddSeconds(20)
+                Do Until f.Enabled OrElse Date.Now > tEnd
+                    Application.DoEvents()
+                Loop
+            End Using
+            Assert.Equal({f.Text}, lstBox)
+            f.Dispose()
+        Finally
+            Directory.Delete(sDir, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DataWindowReadsEachChannelOfTheRecording()
         Dim sDir As String = NewDir()
         Try

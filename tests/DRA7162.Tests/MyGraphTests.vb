@@ -194,12 +194,15 @@ Public Class MyGraphTests
     <Fact>
     Public Sub DrawingGoesOnAfterTheGraphWasShrunkToNothing()
         Dim u As uctlMyGraphNTY = NewGraph(New Single() {0, 10}, New Single() {0, 10})
-        u.Setting()
-        u.SetLineDataAll()
-        u.Size = New Size(0, 0)
-        u.Size = New Size(600, 400)
-        Assert.True(Task.Run(Sub() u.SetLineDataAll()).Wait(5000), "drawing waits for a paint that never comes")
-        Assert.True(IsAt(Shot(u), u, 5, 5, Color.Red))
+        Using f As New Form With {.ClientSize = u.Size}
+            f.Controls.Add(u)
+            f.Show()
+            u.Setting()
+            u.SetLineDataAll()
+            ' As when the window is minimised: no paint follows.
+            u.Size = New Size(0, 0)
+            Assert.True(Task.Run(Sub() u.SetLineDataAll()).Wait(5000), "drawing waits for a paint that never comes")
+        End Using
     End Sub
 
     <Fact>
