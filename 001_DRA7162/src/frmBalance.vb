@@ -66,8 +66,6 @@ Public Class frmBalance
     Private m_blnProcess As Boolean
     Private m_cProcess As clsProcessM_SetBalAndMoni()
 
-    Private m_cInfo_MoniValueInBalDlg As clsInfo_MoniValueInBalDlg
-
     ''' <summary>
     ''' Carries one monitor delivery from the process event to the UI thread.
     ''' </summary>

@@ -678,8 +678,6 @@ L0:
 
     End Sub
     Protected Sub SetPos(ByVal g As Graphics, ByVal f As Font, ByVal s As String, ByVal nP As Integer, ByRef sngX As Single, ByRef sngY As Single)
-        Dim cSize As SizeF
-        cSize = g.MeasureString(s, f)
         SetPos(g.MeasureString(s, f), s, nP, sngX, sngY)
     End Sub
     Protected Sub SetPos(ByVal cSize As SizeF, ByVal s As String, ByVal nP As Integer, ByRef sngX As Single, ByRef sngY As Single, ByVal sngRotate As Single)
@@ -731,8 +729,6 @@ L0:
         End Select
     End Sub
     Protected Sub SetPos(ByVal g As Graphics, ByVal f As Font, ByVal s As String, ByVal nP As Integer, ByRef sngX As Single, ByRef sngY As Single, ByVal sngRotate As Single)
-        Dim cSize As SizeF
-        cSize = g.MeasureString(s, f)
         SetPos(g.MeasureString(s, f), s, nP, sngX, sngY, sngRotate)
     End Sub
 
@@ -851,8 +847,7 @@ L0:
             nDrawType = clsConst.eDrawType.nAll
         Else
             nDrawType = DrawPlotSet(sngX, sngY)
-            ' sngLastX and sngLastY are set after DrawPlotSet because it compares against the
-            ' previous sample's physical values.
+            ' sngLastX and sngLastY keep this sample's physical values.
             ToLastXY(sngX, sngY)
 
         End If
@@ -880,8 +875,6 @@ L0:
     ''' </summary>
     Private Function DrawPlotSet(ByVal sngX() As Single, ByVal sngY() As Single) As clsConst.eDrawType
         '最新点をGxyへ変換し、前回点とも比較し、必要性を検討
-        Dim nLX As Integer
-        Dim nLY As Integer
         Dim i As Integer
         Dim nSamePoint As Integer
         nSamePoint = 0
@@ -890,7 +883,6 @@ L0:
                 GetPointFromPhysic(sngX(i), sngY(i), nCurrGX(i), nCurrGY(i))
             Else
                 GetPointFromPhysic(sngX(i), sngY(i), nCurrGX(i), nCurrGY(i))
-                GetPointFromPhysic(sngLastX(i), sngLastY(i), nLX, nLY)
                 If nCurrGX(i) = nLastGX(i) AndAlso _
                    nCurrGY(i) = nLastGY(i) Then
                     nSamePoint = nSamePoint + 1
@@ -1912,7 +1904,7 @@ L0:
     '（１）物理単位変数
     '（２）描画エリア座標変数
     Private Sub ToLastXY(ByVal sngX() As Single, ByVal sngY() As Single)
-        ' sngLastX and sngLastY hold physical values for DrawPlotSet.
+        ' sngLastX and sngLastY hold the previous sample's physical values.
         For i As Integer = 0 To m_mNumOfLine
             ToLastXY(i, sngX, sngY)
         Next
