@@ -181,17 +181,14 @@ Partial Public Class clsModemCtrl
             ' ReadTimeout without new bytes throws TimeoutException.
             Do Until m_blnRecvFinished = True
                 If m_cCommCtrl.BytesToRead > 0 Then
-                    swWait.Reset()
-                    swWait.Start()
+                    swWait.Restart()
                     ' The buffer is refilled each pass; trailing null padding is trimmed off.
                     ReDim tmpByte(m_nByte - 1)
                     nInCount = m_cCommCtrl.Read(tmpByte, 0, m_nByte)
                     sIn = m_cAscEncode.GetString(tmpByte).Trim(m_chrNull)
                     CheckAscii_ForModem(sIn, nInCount)
-                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
-                    Throw New TimeoutException()
                 Else
-                    Thread.Sleep(1)
+                    WaitForNextBytes(swWait)
                 End If
             Loop
         Catch

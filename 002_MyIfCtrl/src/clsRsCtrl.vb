@@ -149,8 +149,7 @@ Public Class clsRsCtrl
                 ' new bytes throws TimeoutException. The loop ends when CheckAscii sets
                 ' m_blnRecvFinished or an exception escapes.
                 If m_cCommCtrl.BytesToRead > 0 Then
-                    swWait.Reset()
-                    swWait.Start()
+                    swWait.Restart()
                     ' A fresh zeroed buffer on each pass keeps bytes from an earlier chunk out of
                     ' the decoded text.
                     ReDim bytBuf(m_nByte - 1)
@@ -159,10 +158,8 @@ Public Class clsRsCtrl
                     ' become "?". nRecvCount carries the real length.
                     sRes = m_cAscEncode.GetString(bytBuf).Trim(m_chrNull)
                     CheckAscii(sRes, nRecvCount)
-                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
-                    Throw New TimeoutException()
                 Else
-                    System.Threading.Thread.Sleep(1)
+                    WaitForNextBytes(swWait)
                 End If
             Loop
         Catch
@@ -180,22 +177,30 @@ Public Class clsRsCtrl
         Try
             Do While m_blnRecvFinished = False
                 If m_cCommCtrl.BytesToRead > 0 Then
-                    swWait.Reset()
-                    swWait.Start()
+                    swWait.Restart()
                     ReDim bytBuf(m_nByte - 1)
                     nRecvCount = m_cCommCtrl.Read(bytBuf, 0, m_nByte)
                     ' CheckBinary gets the full buffer; only the first nRecvCount bytes are new
                     ' data.
                     CheckBinary(bytBuf, nRecvCount)
-                ElseIf m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
-                    Throw New TimeoutException()
                 Else
-                    System.Threading.Thread.Sleep(1)
+                    WaitForNextBytes(swWait)
                 End If
             Loop
         Catch
             Throw
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Called while no bytes are waiting: throws TimeoutException once swWait has run for
+    ''' ReadTimeout since the last bytes came, else waits 1 ms.
+    ''' </summary>
+    Protected Sub WaitForNextBytes(ByVal swWait As Stopwatch)
+        If m_cCommCtrl.ReadTimeout <> SerialPort.InfiniteTimeout AndAlso swWait.ElapsedMilliseconds >= m_cCommCtrl.ReadTimeout Then
+            Throw New TimeoutException()
+        End If
+        System.Threading.Thread.Sleep(1)
     End Sub
 
 End Class
