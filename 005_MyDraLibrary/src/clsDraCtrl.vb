@@ -1037,6 +1037,13 @@ Public Class clsDraCtrl
         Next
     End Sub
 
+    ''' <summary>
+    ''' Level n is stored as n+1 when not negative and as n when negative, so that 0 stays free
+    ''' for channels that take no value.
+    ''' </summary>
+    Private Shared Function ToLevelSlot(ByVal nLevel As Integer) As Integer
+        Return If(nLevel >= 0, nLevel + 1, nLevel)
+    End Function
     Protected Sub SetChAndTGL_ForSetDra(ByVal cConds As clsDraChCondCollection)
         Dim nARY() As Integer = New Integer(m_nLCh_Def - 1) {}
         '----------------------通常----------------------
@@ -1048,15 +1055,14 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(通常)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 0) Then
-                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
+                nARY(c.nCh - 1) = ToLevelSlot(c.nDTrgLevelDra)
             End If
         Next
 
         '実際のデータ設定処理
         Dim ii As Integer
-        ' Level n is stored as n+1 when not negative and as n when negative, so that 0 stays free
-        ' for channels that take no value; the first loop matches ii+1, the second ii, and both
-        ' send ii. Each of the 65536 values costs one call, but only
+        ' Levels are stored by ToLevelSlot, so the first loop matches ii+1, the second ii, and
+        ' both send ii. Each of the 65536 values costs one call, but only
         ' values held by some channel send anything.
         For ii = 0 To 32767
             SetChAndAny(nARY, ii + 1, "TGL " & ii.ToString())
@@ -1070,7 +1076,7 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(アンド)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 1) Then
-                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
+                nARY(c.nCh - 1) = ToLevelSlot(c.nDTrgLevelDra)
             End If
         Next
 
@@ -1087,7 +1093,7 @@ Public Class clsDraCtrl
         '取り込みON, D.T,トリガレベル(オア)を格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 2) Then
-                nARY(c.nCh - 1) = If(c.nDTrgLevelDra >= 0, c.nDTrgLevelDra + 1, c.nDTrgLevelDra)
+                nARY(c.nCh - 1) = ToLevelSlot(c.nDTrgLevelDra)
             End If
         Next
 
@@ -1115,8 +1121,7 @@ Public Class clsDraCtrl
             Dim sngPercent As Single = nConsecutiveTriggerLevelPersent / 100
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 0) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
-                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
+                    nEXL(c.nCh - 1) = ToLevelSlot(GetConsecutiveTriggerLevelDra(c, sngPercent))
                 End If
             Next
 
@@ -1136,8 +1141,7 @@ Public Class clsDraCtrl
             '取り込みON, D.T,トリガレベルを格納
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 1) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
-                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
+                    nEXL(c.nCh - 1) = ToLevelSlot(GetConsecutiveTriggerLevelDra(c, sngPercent))
                 End If
             Next
 
@@ -1154,8 +1158,7 @@ Public Class clsDraCtrl
             '取り込みON, D.T,トリガレベルを格納
             For Each c As clsDraChCond In cConds.GetValueList
                 If ((c.nOnOff = 1) AndAlso (c.nDTrgOnOff = 1)) AndAlso (c.nDTrgTypeNum = 2) Then
-                    nEXL(c.nCh - 1) = GetConsecutiveTriggerLevelDra(c, sngPercent)
-                    If nEXL(c.nCh - 1) >= 0 Then nEXL(c.nCh - 1) += 1
+                    nEXL(c.nCh - 1) = ToLevelSlot(GetConsecutiveTriggerLevelDra(c, sngPercent))
                 End If
             Next
 
@@ -1255,7 +1258,7 @@ Public Class clsDraCtrl
         '取り込みON, アッパーONのch,アッパーレベルを格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nUpperOnOff = 1)) Then
-                nARY(c.nCh - 1) = If(c.nUpperLevelDra >= 0, c.nUpperLevelDra + 1, c.nUpperLevelDra)
+                nARY(c.nCh - 1) = ToLevelSlot(c.nUpperLevelDra)
             End If
         Next
 
@@ -1294,7 +1297,7 @@ Public Class clsDraCtrl
         '取り込みON, ロワーONのch,ロワーレベルを格納
         For Each c As clsDraChCond In cConds.GetValueList
             If ((c.nOnOff = 1) AndAlso (c.nLowerOnOff = 1)) Then
-                nARY(c.nCh - 1) = If(c.nLowerLevelDra >= 0, c.nLowerLevelDra + 1, c.nLowerLevelDra)
+                nARY(c.nCh - 1) = ToLevelSlot(c.nLowerLevelDra)
             End If
         Next
 
