@@ -1373,7 +1373,7 @@ Public Class frmCal
         m_fOwner.shortProcess_Moni_ARM(cProcM.nProcessIndex - 1) = shortARM
 
         If System.Threading.Interlocked.Decrement(m_nProcessCount_MoniValue) = 0 Then
-            System.Threading.Interlocked.Add(m_nProcessCount_MoniValue, m_cDraCtrls.Count)
+            m_nProcessCount_MoniValue = m_cDraCtrls.Count
             Dim th As New System.Threading.Thread(AddressOf m_fOwner.SetMoniValue_ScrollMoni)
             th.Start(m_cProcess_CalAndMoni)
         End If
