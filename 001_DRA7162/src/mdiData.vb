@@ -292,7 +292,7 @@ Public Class mdiData
 		RemoveHandler frmMe.FormClosed, AddressOf CloseChildFrom_GraphTY
 		' ボタンやメニュー項目設定
 		SetButtonAndMenu_ByChildForm(1)
-		SetEnabled_MenuWindow(If(Array.IndexOf(MdiChildren, frmMe) >= 0, 1, 0))
+		SetEnabled_MenuWindow(frmMe)
 		Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
 		' The shared data entry is dropped only when this is the last graph for the key and no
 		' list window shows it.
@@ -347,7 +347,7 @@ Public Class mdiData
 		RemoveHandler frmMe.FormClosed, AddressOf CloseChildFrom_DataList
 		' ボタンやメニュー項目設定
 		SetButtonAndMenu_ByChildForm(1)
-		SetEnabled_MenuWindow(If(Array.IndexOf(MdiChildren, frmMe) >= 0, 1, 0))
+		SetEnabled_MenuWindow(frmMe)
 		Dim sKey As String = CType(frmMe.Tag, clsChildTag).sKey
 		' Only one list exists per key, so the entry is dropped when no graph for the key remains.
 		If GetViewBoolean(m_sMark_GraphTY, sKey, False) = False Then
@@ -852,14 +852,14 @@ Public Class mdiData
 
 	End Sub
 
-	Private Sub SetEnabled_MenuWindow()
-		SetEnabled_MenuWindow(0)
-	End Sub
-
-	Private Sub SetEnabled_MenuWindow(ByVal nForm As Integer)
+	''' <summary>
+	''' fClosing is a child being closed: it is not counted while it is still among the MDI
+	''' children (under Mono it is already gone when FormClosed runs).
+	''' </summary>
+	Private Sub SetEnabled_MenuWindow(Optional ByVal fClosing As Form = Nothing)
 
 		' Only graph and list children count toward enabling the window commands.
-		If (GetCount_ChildForm(m_sMark_GraphTY) + GetCount_ChildForm(m_sMark_DataList)) <= nForm Then
+		If (GetCount_ChildForm(m_sMark_GraphTY) + GetCount_ChildForm(m_sMark_DataList)) <= If(Array.IndexOf(MdiChildren, fClosing) >= 0, 1, 0) Then
 			' 0枚
 			menuWindowCascade.Enabled = False
 			menuWindowTileVerticle.Enabled = False
