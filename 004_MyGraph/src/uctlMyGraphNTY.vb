@@ -563,13 +563,19 @@ Public Class uctlMyGraphNTY
     Public Sub Setting()
         blnSetting = True
         SetGraphRect(pictGraph.ClientRectangle)
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            SetChartRect(Gr)
-        End Using
+        SetChartRect()
         ' Type 8 clears the bitmap and redraws every chart from scratch.
         nDrawType = 8
         Using Gr As Graphics = pictGraph.CreateGraphics()
             Draw(Gr)
+        End Using
+    End Sub
+    ''' <summary>
+    ''' Charts draw into the shared base bitmap; this copy is what makes an update visible.
+    ''' </summary>
+    Private Sub ShowBase()
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Gr.DrawImage(m_imgBase, 0, 0)
         End Using
     End Sub
     Public Event evtSetMoniDataEnd(ByVal sender As Object)
@@ -587,7 +593,6 @@ Public Class uctlMyGraphNTY
         ' While set, Paint is skipped and picture box resizes are deferred.
         m_blnDrawLine = True
 
-        Dim Gr As Graphics
         Dim cChart As clsChartTY
 
         For Each cChart In m_cChartArray
@@ -595,10 +600,7 @@ Public Class uctlMyGraphNTY
         Next
 
 
-        Gr = pictGraph.CreateGraphics
-        ' Charts draw into the shared base bitmap; this copy is what makes the update visible.
-        Gr.DrawImage(m_imgBase, 0, 0)
-        Gr.Dispose()
+        ShowBase()
 
         m_blnDrawLine = False
         ' The end event is raised only after the screen has been updated.
@@ -618,9 +620,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineData()
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
 
@@ -642,9 +642,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataMass()
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
 
@@ -665,9 +663,7 @@ Public Class uctlMyGraphNTY
         ' iChart is a 0-based chart index; iLine is passed to that chart unchanged.
         m_cChartArray(iChart).SetLineDataAll_NLine(iLine)
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
 
@@ -684,9 +680,7 @@ Public Class uctlMyGraphNTY
 
         m_cChartArray(iChart).SetLineDataAll()
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
 
@@ -707,9 +701,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataAll()
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
 
@@ -746,9 +738,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(12)
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
         ' A resize that arrived while drawing is applied now, on the UI thread.
@@ -773,9 +763,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(10)
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
         If m_blnResize_Waiting Then
@@ -799,9 +787,7 @@ Public Class uctlMyGraphNTY
             cChart.SetLineDataScrollMoni(11)
         Next
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Gr.DrawImage(m_imgBase, 0, 0)
-        End Using
+        ShowBase()
 
         m_blnDrawLine = False
         If m_blnResize_Waiting Then
@@ -916,9 +902,7 @@ Public Class uctlMyGraphNTY
     End Sub
     Public Sub PrResetRect()
         SetGraphRect(pictGraph.ClientRectangle)
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            SetChartRect(Gr)
-        End Using
+        SetChartRect()
 
         Dim cChart As clsChartTY
         For Each cChart In m_cChartArray
