@@ -529,7 +529,6 @@ Public Class uctlMyGraph
 #End Region
     '描画エリアの設定完了。（これが無いと描画しない）
     Public Sub Setting()    '部品生成後１度だけ実行する
-        Dim Gr As Graphics
         blnSetting = True
         '描画エリアを取得
         m_tRectVisible = pictGraph.ClientRectangle
@@ -540,9 +539,7 @@ Public Class uctlMyGraph
         If m_nNumOfLine = 0 Then
             ' With no lines there is nothing to scan, so only the frame, grid and labels are
             ' drawn.
-            Gr = pictGraph.CreateGraphics
-            Draw(Gr)
-            Gr.Dispose()
+            Draw()
             Return
         End If
 
@@ -783,9 +780,7 @@ L0:
             nDrawType = DrawMoniSet(m_sngMoniX, m_sngMoniY)
         End If
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Draw(Gr)
-        End Using
+        Draw()
 
         RaiseEvent evtSetMoniDataEnd(Me)
     End Sub
@@ -852,9 +847,7 @@ L0:
 
         End If
 
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Draw(Gr)
-        End Using
+        Draw()
         RaiseEvent evtSetLineDataEnd(Me)
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -957,9 +950,7 @@ L0:
         End If
 
         '描画処理
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Draw(Gr)
-        End Using
+        Draw()
 
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -989,9 +980,7 @@ L0:
 
         '描画処理
         nDrawType = clsConst.eDrawType.nAll
-        Using Gr As Graphics = pictGraph.CreateGraphics
-            Draw(Gr)
-        End Using
+        Draw()
 
         '描画中フラグをOFF
         m_blnDrawLine = False
@@ -1076,6 +1065,14 @@ L0:
 
     '描画処理
     Private Delegate Sub DrawDelegate(ByVal Gr As Graphics)
+    ''' <summary>
+    ''' Draws on a Graphics of the picture box, released once drawing is done.
+    ''' </summary>
+    Private Sub Draw()
+        Using Gr As Graphics = pictGraph.CreateGraphics
+            Draw(Gr)
+        End Using
+    End Sub
     ''' <summary>
     ''' Invoke is synchronous, so a caller on a worker thread waits until the UI thread has drawn.
     ''' The Graphics from CreateGraphics is passed across as it is.
