@@ -132,22 +132,33 @@ Public Class FileJobsTests
         End Using
     End Sub
 
+    ''' <summary>The file conversion window on sDir's recordings, writing CSV into sCsvDir, shown.</summary>
+    Private Shared Function ShowFileConv(sDir As String, sCsvDir As String) As frmFileConv
+        Dim cPer As New clsEnvironPersonal()
+        cPer.SetInit(sDir)
+        cPer.sPath_FileConvDat = sDir : cPer.sPath_FileConvCsv = sCsvDir
+        Dim f As New frmFileConv With {.cEnvironPersonal = cPer, .cExtns = New clsExtns(), .sAppExeName = "DRA7162", .cSetCond = New clsSetCond()}
+        f.Show()
+        Return f
+    End Function
+
+    ''' <summary>Converts the first recording and runs the messages until the window is enabled again.</summary>
+    Private Shared Sub ConvertFirst(f As frmFileConv)
+        f.lvSource.Items(0).Checked = True
+        f.btnConv.PerformClick()
+        Dim tEnd As Date = Date.Now.AddSeconds(20)
+        Do Until f.Enabled OrElse Date.Now > tEnd
+            Application.DoEvents()
+        Loop
+    End Sub
+
     <Fact>
     Public Sub FileConvWritesTheRecordingAsCsv()
         Dim sDir As String = NewDir()
         Try
             WriteRecording(sDir, New Short() {100, -200, 300}, New Short() {7, 8, 9})
-            Dim cPer As New clsEnvironPersonal()
-            cPer.SetInit(sDir)
-            cPer.sPath_FileConvDat = sDir : cPer.sPath_FileConvCsv = sDir
-            Dim f As New frmFileConv With {.cEnvironPersonal = cPer, .cExtns = New clsExtns(), .sAppExeName = "DRA7162", .cSetCond = New clsSetCond()}
-            f.Show()
-            f.lvSource.Items(0).Checked = True
-            f.btnConv.PerformClick()
-            Dim tEnd As Date = Date.Now.AddSeconds(20)
-            Do Until f.Enabled OrElse Date.Now > tEnd
-                Application.DoEvents()
-            Loop
+            Dim f As frmFileConv = ShowFileConv(sDir, sDir)
+            ConvertFirst(f)
             f.Dispose()
             Dim sLines As String() = File.ReadAllLines(Path.Combine(sDir, "rec.csv"))
             Assert.Equal({"TIME,CH.1,CH.2", "(Sec.),LOAD,CH2", "0.000,100,7", "0.001,-200,8", "0.002,300,9"}, sLines.Skip(sLines.Length - 5))
@@ -162,13 +173,9 @@ Public Class FileJobsTests
         Dim lstBox As New List(Of String)
         Try
             WriteRecording(sDir, New Short() {100}, New Short() {7})
-            Dim cPer As New clsEnvironPersonal()
-            cPer.SetInit(sDir)
-            cPer.sPath_FileConvDat = sDir : cPer.sPath_FileConvCsv = Path.Combine(sDir, "csv")
-            Directory.CreateDirectory(cPer.sPath_FileConvCsv)
-            Dim f As New frmFileConv With {.cEnvironPersonal = cPer, .cExtns = New clsExtns(), .sAppExeName = "DRA7162", .cSetCond = New clsSetCond()}
-            f.Show()
-            Directory.Delete(cPer.sPath_FileConvCsv)
+            Dim sCsvDir As String = Directory.CreateDirectory(Path.Combine(sDir, "csv")).FullName
+            Dim f As frmFileConv = ShowFileConv(sDir, sCsvDir)
+            Directory.Delete(sCsvDir)
             Using tBox As New Timer With {.Interval = 200}
                 AddHandler tBox.Tick, Sub()
                                           For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso x.GetType().Name = "MessageBoxForm").ToArray()
@@ -176,12 +183,7 @@ Public Class FileJobsTests
                                           Next
                                       End Sub
                 tBox.Start()
-                f.lvSource.Items(0).Checked = True
-                f.btnConv.PerformClick()
-                Dim tEnd As Date = Date.Now.AddSeconds(20)
-                Do Until f.Enabled OrElse Date.Now > tEnd
-                    Application.DoEvents()
-                Loop
+                ConvertFirst(f)
             End Using
             Assert.Equal({f.Text}, lstBox)
             f.Dispose()

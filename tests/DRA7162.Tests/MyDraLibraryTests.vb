@@ -123,34 +123,23 @@ Public Class MyDraLibraryTests
         Assert.Equal(-960.0F, cond.cDraChConds(4).sngCoeffB)
     End Sub
 
-    <Fact>
-    Public Sub NegativeTriggerContinuousAndAlarmLevelsGoOutAsTheyAre()
+    <Theory>
+    <InlineData(-1000)>
+    <InlineData(-1)>
+    Public Sub NegativeTriggerContinuousAndAlarmLevelsGoOutAsTheyAre(nLevel As Integer)
         m_dicAnswer("MDT") = Function(ch) "0"
         Dim cond As New clsDraCond("DRA-162B", 1, 16)
         cond.cCommonCond.nOnOffMemoryPartitionTrigger = 1
         cond.cCommonCond.nContinuousTriggerLevelPercent = 100
         For ch = 1 To 3
-            cond.cDraChConds(ch).nDTrgOnOff = 1 : cond.cDraChConds(ch).nDTrgTypeNum = ch - 1 : cond.cDraChConds(ch).sngDTrgLevel = -1000
+            cond.cDraChConds(ch).nDTrgOnOff = 1 : cond.cDraChConds(ch).nDTrgTypeNum = ch - 1 : cond.cDraChConds(ch).sngDTrgLevel = nLevel
         Next
-        cond.cDraChConds(1).nUpperOnOff = 1 : cond.cDraChConds(1).sngUpperLevel = -1000
-        cond.cDraChConds(1).nLowerOnOff = 1 : cond.cDraChConds(1).sngLowerLevel = -1000
+        cond.cDraChConds(1).nUpperOnOff = 1 : cond.cDraChConds(1).sngUpperLevel = nLevel
+        cond.cDraChConds(1).nLowerOnOff = 1 : cond.cDraChConds(1).sngLowerLevel = nLevel
         cond.cDraChConds.SetOnOffArrayAll()
         Dim sent = Run(Sub(c) c.SetBalance(cond, False))
-        AssertInOrder(sent, "TGL -1000", "TGL -1000U", "TGL -1000L", "EXL -1000", "EXL -1000U", "EXL -1000L", "UPP -1000", "LOW -1000")
-    End Sub
-
-    <Fact>
-    Public Sub TriggerAndAlarmLevelMinusOneGoesOut()
-        m_dicAnswer("MDT") = Function(ch) "0"
-        Dim cond As New clsDraCond("DRA-162B", 1, 16)
-        cond.cCommonCond.nOnOffMemoryPartitionTrigger = 1
-        cond.cCommonCond.nContinuousTriggerLevelPercent = 100
-        cond.cDraChConds(1).nDTrgOnOff = 1 : cond.cDraChConds(1).sngDTrgLevel = -1
-        cond.cDraChConds(1).nUpperOnOff = 1 : cond.cDraChConds(1).sngUpperLevel = -1
-        cond.cDraChConds(1).nLowerOnOff = 1 : cond.cDraChConds(1).sngLowerLevel = -1
-        cond.cDraChConds.SetOnOffArrayAll()
-        Dim sent = Run(Sub(c) c.SetBalance(cond, False))
-        AssertInOrder(sent, "TGL -1", "EXL -1", "UPP -1", "LOW -1")
+        Dim s As String = nLevel.ToString()
+        AssertInOrder(sent, "TGL " & s, "TGL " & s & "U", "TGL " & s & "L", "EXL " & s, "EXL " & s & "U", "EXL " & s & "L", "UPP " & s, "LOW " & s)
     End Sub
 
     <Fact>
