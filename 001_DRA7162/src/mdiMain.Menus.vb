@@ -953,13 +953,14 @@ Partial Public Class mdiMain
     End Sub
 
     Private Sub End_Connect_SetForm_Sub()
-        End_Process_SetForm()
         ' The returned count is converted to Boolean, so any recorder with a message counts as a
         ' failure.
         If DispMessageBox(m_sProcessName) Then
             'エラーありの場合、未接続状態を維持する
             m_cDraCtrls.CloseIf()
         End If
+        ' The form is restored after a failure has closed the links, so it shows them as closed.
+        End_Process_SetForm()
         SetCursor(Cursors.Default)
         SetStringStatusLabel(String.Empty)
         ' Cleared last so Connect refuses a second run until the form has been restored and any

@@ -58,6 +58,43 @@ Public Class ConnectTests
     End Sub
 
     <Fact>
+    Public Sub ConnectFailingOnTheSecondRecorderLeavesTheWindowDisconnected()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim nClosedPort As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Using r As New RecorderStandIn()
+            Dim cSet As New clsSetCond()
+            cSet.cDraConds = New MyDraLibrary.clsDraCondCollection("DRA-162B", 2, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)
+            For i As Integer = 1 To 2
+                With CType(cSet.cDraConds.ItemByKey(i).cIfCond, MyIfCtrl.clsSocketCond)
+                    .sHostIP = IPAddress.Loopback.ToString()
+                    .nPortNumber = If(i = 1, r.nPort(0), nClosedPort)
+                End With
+            Next
+            Dim f As mdiMain = DRA7162Tests.NewMainWindow()
+            f.cSetCond = cSet
+            ' Connect shows the second recorder's error in a message box, which this closes.
+            Dim t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each o As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
+                                       o.Close()
+                                   Next
+                               End Sub
+            Try
+                f.Show()
+                t.Start()
+                f.btnConnect.PerformClick()
+                Assert.True(f.btnConnect.Enabled)
+                Assert.False(f.btnMoni.Enabled)
+            Finally
+                t.Dispose()
+                f.Dispose()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConnectWithNothingListeningLeavesLinkClosedWithConnectionError()
         modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
         Dim l As New TcpListener(IPAddress.Loopback, 0)
