@@ -166,8 +166,8 @@ Public Class clsItemDouble
         Try
             For ii = 0 To m_Dat.Length - 1
                 ' Division by zero does not throw for Double. Values become infinity or NaN and 0
-                ' is returned.
-                m_Dat(ii) /= dblPara
+                ' is returned. Missing positions keep the marker.
+                If m_Dat(ii) <> m_dblHoleData Then m_Dat(ii) /= dblPara
             Next
 
             m_blnMaxMin = False
@@ -184,7 +184,7 @@ Public Class clsItemDouble
 
         Try
             For ii = 0 To m_Dat.Length - 1
-                m_Dat(ii) *= dblPara
+                If m_Dat(ii) <> m_dblHoleData Then m_Dat(ii) *= dblPara
             Next
 
             m_blnMaxMin = False

@@ -246,12 +246,11 @@ Public Class clsItemSingle
     ''' <returns>成否（0:成功、-1:失敗）</returns>
     Protected Friend Overrides Function DivDataArray(ByVal sngPara As Single) As Integer
         ' Division by zero does not throw: non-zero values become infinity and zeros become NaN,
-        ' so the Catch fires only when m_Dat is unset. Missing positions are divided too: -1.0E+38
-        ' / 2 gives -5.0E+37, which then counts as a reading.
+        ' so the Catch fires only when m_Dat is unset. Missing positions keep the marker.
         m_blnMaxMin = False
         Try
             For i As Integer = 0 To m_Dat.Length() - 1
-                m_Dat(i) /= sngPara
+                If m_Dat(i) <> m_sngHoleData Then m_Dat(i) /= sngPara
             Next
 
             m_blnMaxMin = False
@@ -267,12 +266,11 @@ Public Class clsItemSingle
     ''' <param name="sngPara">値</param>
     ''' <returns>成否（0:成功、-1:失敗）</returns>
     Protected Friend Overrides Function TimesDataArray(ByVal sngPara As Single) As Integer
-        ' Missing positions are multiplied too and stop matching the marker. For example, -1.0E+38
-        ' times 10 exceeds the Single range and becomes negative infinity.
+        ' Missing positions keep the marker.
         m_blnMaxMin = False
         Try
             For i As Integer = 0 To m_Dat.Length() - 1
-                m_Dat(i) *= sngPara
+                If m_Dat(i) <> m_sngHoleData Then m_Dat(i) *= sngPara
             Next
 
             m_blnMaxMin = False

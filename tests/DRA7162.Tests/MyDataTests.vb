@@ -42,6 +42,18 @@ Public Class MyDataTests
     End Sub
 
     <Fact>
+    Public Sub DivisionAndMultiplicationLeaveHolesMissing()
+        Dim c As clsItemCollection = NewCollection()
+        c.SetValueByKey(2, 0, 3.0F)
+        c.SetValueByKey(12, 0, 4.0)
+        c.DivDataArrayByKey(2, 2.0F)
+        c.TimesDataArrayByKey(2, 10.0F)
+        c.DivDataArrayByKey(12, 2.0)
+        c.TimesDataArrayByKey(12, 10.0)
+        Assert.Equal("15.00" & vbTab & "20" & vbCrLf & vbTab & vbCrLf, c.GetValueStringWithFormatByIndex(1, 0, 2, 1, vbCrLf))
+    End Sub
+
+    <Fact>
     Public Sub SetHoleDataParsesTextForTheItemsType()
         Dim c As clsItemCollection = NewCollection()
         c.SetHoleData(2, "-9")
