@@ -153,8 +153,8 @@ Public Class clsLine : Implements IDisposable
             Case eLineStyles.n1Ten : m_cLineType = New clsLine1Ten
             Case eLineStyles.n1TenW : m_cLineType = New clsLine1TenW
             Case eLineStyles.n2Ten : m_cLineType = New clsLine2Ten
-            Case eLineStyles.nDash
-
+            ' As in DrawLine_Printer, the dash style draws solid.
+            Case eLineStyles.nDash : m_cLineType = New clsLineSolid
         End Select
         m_cLineType.tLineColor = m_tLineColor
         m_cLineType.nLineWidth = m_nLineWidth
