@@ -988,6 +988,10 @@ Public Class clsChartTY
                     DrawAlarm(Gr)
                     Gr.SetClip(m_tRect)
                     DrawLineMass(Gr)
+                Case clsConst.eDrawType.nAll_NLine
+                    DrawAlarm(Gr)
+                    Gr.SetClip(m_tRect)
+                    DrawLineAll_NLine(Gr, iSetLineDataAll_NLine)
                 Case clsConst.eDrawType.nAll, clsConst.eDrawType.nAllAndMoniPoint, clsConst.eDrawType.nSetting
                     ' The extremes are recomputed from all data before this full redraw only when
                     ' either axis auto-scales its maximum.

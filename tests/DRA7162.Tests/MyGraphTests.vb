@@ -84,6 +84,10 @@ Public Class MyGraphTests
         Assert.True(IsAt(bmp, u, 9, 3, Color.Red))
         Assert.True(IsAt(bmp, u, 3, 5, Color.Red))
         Assert.False(IsAt(bmp, u, 9, 9, Color.Red))
+        ' One line drawn again with its new data, the scales unchanged.
+        m_cDatas.SetValueByKey(1, 1, 2.0F)
+        u.SetLineDataALL_NLine(0, 0)
+        Assert.True(IsAt(Shot(u), u, 5, 2, Color.Red))
     End Sub
 
     <Fact>
@@ -148,6 +152,11 @@ Public Class MyGraphTests
             If bmp.GetPixel(x, y).ToArgb() = Color.Red.ToArgb() Then nRed += 1
         Next
         Assert.InRange(nRed, 40, 60)
+
+        u(0).cLines.SetLine(0, Color.Red, eLineStyles.nDash, 1, Color.Blue, eMarkStyles.nNone, 0, 1,
+                            Color.Red, eMarkStyles.nNone, 0, 1, Color.Red, eMarkStyles.nNone, 0, 1)
+        u.SetLineDataAll()
+        Assert.True(IsAt(Shot(u), u, 2.5, 5, Color.Red))
     End Sub
 
     ' As mdiMain feeds the scroll monitor: two points, index 0 the previous sample, index 1 the new.
