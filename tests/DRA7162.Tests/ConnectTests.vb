@@ -57,12 +57,17 @@ Public Class ConnectTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub ConnectFailingOnTheSecondRecorderLeavesTheWindowDisconnected()
+    ''' <summary>A loopback port that was free a moment ago and that nothing listens on.</summary>
+    Private Shared Function ClosedPort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
-        Dim nClosedPort As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        ClosedPort = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
+    End Function
+
+    <Fact>
+    Public Sub ConnectFailingOnTheSecondRecorderLeavesTheWindowDisconnected()
+        Dim nClosedPort As Integer = ClosedPort()
         Using r As New RecorderStandIn()
             Dim cSet As New clsSetCond()
             cSet.cDraConds = New MyDraLibrary.clsDraCondCollection("DRA-162B", 2, 16, MyIfCtrl.clsIfConst.eIfType.nSocket)
@@ -97,10 +102,7 @@ Public Class ConnectTests
     <Fact>
     Public Sub ConnectWithNothingListeningLeavesLinkClosedWithConnectionError()
         modMain.Global_CI = New Globalization.CultureInfo("ja-JP")
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim cIf As New MyIfCtrl.clsSocketCond With {.sHostIP = IPAddress.Loopback.ToString(), .nPortNumber = CType(l.LocalEndpoint, IPEndPoint).Port}
-        l.Stop()
+        Dim cIf As New MyIfCtrl.clsSocketCond With {.sHostIP = IPAddress.Loopback.ToString(), .nPortNumber = ClosedPort()}
         Dim cCtrls As New MyDraLibrary.clsDraCtrlCollection()
         Dim cCtrl As New MyDraLibrary.clsDra162BCtrl()
         cCtrl.SetCond(cIf)
